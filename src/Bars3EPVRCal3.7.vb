@@ -8,9 +8,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Public Class Bars3EPVRCal3
     Inherits System.Windows.Forms.Form
 
-    Dim KDispMax() As Integer, KEfmax() As Integer, KEfmin() As Integer, KFLvibMax() As Integer, _
-        KindMises(,) As Integer, KPfmax() As Integer, KPfmin() As Integer
-
     '
     Private Sub ResFile3(ByVal iconv As Integer)
 

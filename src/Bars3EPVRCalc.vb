@@ -156,7 +156,7 @@ Public Class Bars3EPVRCalc
 
         TmpFileOut()
         VCosCalc(kh)
-        Dim frm2 As New Bars3EPVRCal2
+        Dim frm2 As New Bars3EPVRCal3
         frm2.Show()
         Me.Close()
 

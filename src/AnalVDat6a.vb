@@ -1,0 +1,3 @@
+Public Class AnalVDat6a
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Bars3EPMDat1
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Bars3EPVRDat1
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Bars3EPVRDat3
+
+End Class

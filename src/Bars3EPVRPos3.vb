@@ -1,0 +1,3 @@
+Public Class Bars3EPVRPos3
+
+End Class

@@ -1,0 +1,3 @@
+Public Class Bars3EPVRPos6
+
+End Class

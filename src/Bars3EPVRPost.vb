@@ -1,0 +1,3 @@
+Public Class Bars3EPVRPost
+
+End Class

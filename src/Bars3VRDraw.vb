@@ -1,0 +1,3 @@
+Public Class Bars3VRDraw
+
+End Class
