@@ -105,7 +105,7 @@ Partial Public Class Bars3EPVRCal3
                                 Cmatb(IE) = Cmatb(IE) + val1 * tcos(ii)
                             End If
                         Next ii
-                        For ii = i To 3
+                        For ii = 1 To 3
                             kd = fval1(ii)
                             If kd > 0 Then
                                 '剛性マトリックスの非対角項者のアドレスを求める
@@ -443,7 +443,7 @@ Partial Public Class Bars3EPVRCal3
                     ja = ja + 1
                     If iredu = 0 Then
                         jd = ja
-                    Else
+                    ElseIf iy <= jb Then
                         jd = Lcomp(ja)
                     End If
                     ' A beam node has six slots but only jb unknowns; the extra slots get equation

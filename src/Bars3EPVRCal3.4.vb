@@ -585,6 +585,7 @@ Partial Public Class Bars3EPVRCal3
                         Next kk
                         sm(3) = sm(0)
                         sm(4) = sm(0)
+                        smax(ii) = sm(0) : smin(ii) = sm(0) : smize = 0.0!
                     End If
 
                 Else

@@ -416,6 +416,11 @@ Partial Public Class Bars3EPVRCal3
             NvarPDSet()
             'Nall Re-definition
             Nall = LrD(Npoint) - 1 + NvarPD(Npoint)
+            For imat = 1 To Npoint
+                For j = LrD(imat) To LrD(imat) + NvarPD(imat) - 1
+                    Nodemb(j) = imat
+                Next j
+            Next imat
             '
             ReDim Lr(Npoint)
             ' Lr gives each node the start of its block in compressed order, using NvarP of that

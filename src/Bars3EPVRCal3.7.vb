@@ -416,94 +416,68 @@ skip:        Next
         '
     End Sub
     '
-    Private Sub SpringSet()
+    Private Sub SpringSet(ByVal iredu As Integer)
         '
         ' 各バネ要素の剛性マトリックスを求め全体剛性マトリックスへ加算する
         '  バネ剛性は単位長さあたり(m)の剛性であるから要素長L(m)をかけて(EA/l)L とする
         '
         ' ローカルベクトル(y軸方向をやや傾ける)
         ' 直方向は単位長さ当たりに直している
-        Dim Ie As Integer, Ij As Integer, Ik As Integer, Ir As Integer
-        Dim Iep As Integer, I As Integer, Im As Integer, K As Integer, M As Integer
-        Dim Sg As Single
-        '
-        Dim Cosv(3) As Single, Xp(3) As Single, Yp(3) As Single, Bm(3) As Single, Pm(3) As Single
+        ' iredu = 0: 縮小前の方程式番号（静解析）、1: 縮小後の番号 Lcomp（動解析、拘束成分は 0 で飛ばす）
+        Dim Ie As Integer, Ik As Integer, I As Integer, Im As Integer, K As Integer, M As Integer
+        Dim Cosv(3) As Single, Xp(3) As Single, Yp(3) As Single, Bm(6) As Single
+        Dim Lq(6) As Integer
         '
         For Ie = 1 To Nspring
+            ' 両端（第２節点が 0 なら地盤）の並進３成分の方程式番号
+            For I = 1 To 6
+                Im = KPspring(Ie, (I + 2) \ 3) : Lq(I) = 0
+                If Im > 0 Then
+                    If Ntype < 3 And iredu = 0 Then
+                        Lq(I) = Ndim * (Kcomp(Im) - 1) + (I - 1) Mod 3 + 1
+                    ElseIf iredu = 0 Then
+                        Lq(I) = Lr(Im) - 1 + (I - 1) Mod 3 + 1
+                    ElseIf Ntype < 3 Then
+                        Lq(I) = Lcomp(Ndim * (Im - 1) + (I - 1) Mod 3 + 1)
+                    Else
+                        Lq(I) = Lcomp(LrD(Im) - 1 + (I - 1) Mod 3 + 1)
+                    End If
+                End If
+            Next
             ' KPspring(Ie, 2) = 0 marks a spring from node KPspring(Ie, 1) to fixed ground. Only
             ' that node's three translational diagonals and loads change.
             If KPspring(Ie, 2) = 0 Then
-                ' 地盤（バネを取り付けている）節点の指定変位(0)の自由度は、剛性
-                ' マトリックスではなく、変位ベクトルへ既知変位寄与の移項をしているので剛性
-                ' だけを消去する。（マトリックスは構造力学的対称性を保つため、縦と横が対象
-                ' 位置にある）
-                ' 変位ベクトルへは何も与えないことにも注目（計算は(0)変位に対して行われ、
-                ' (地盤)の変位は計算されていない）
-                '
-                If Ntype < 3 Then
-                    ' Im is the offset just before the node's first equation and is incremented
-                    ' before use, so the translations are Im+1 to Im+3.
-                    Im = Ndim * (Kcomp(KPspring(Ie, 1)) - 1)
-                Else
-                    Im = Lr(KPspring(Ie, 1)) - 1    '2006'03'1
-                End If
                 ' 1～3(並進自由度3成分）の変位のみに対してスプリングの作用がある
                 For I = 1 To 3
-                    Im = Im + 1 : Ik = Idiag(Im) : Tk(Ik) = Tk(Ik) - Cspring(Ie, I) : TfD(Im) = TfD(Im) + Fspring(Ie, I)
+                    Im = Lq(I)
+                    If Im > 0 Then
+                        Ik = Idiag(Im) : Tk(Ik) = Tk(Ik) + Cspring(Ie, I)
+                        If iredu = 0 Then TfD(Im) = TfD(Im) + Fspring(Ie, I)
+                    End If
                 Next
             Else
-                ' 退避した節点がなく、どちらの点も構造外の節点の場合プラスの値
-                Ir = KPspring(Ie, 1) : Ij = KPspring(Ie, 2)
-                Xp(1) = Xdata(Ir) : Xp(2) = Ydata(Ir) : Xp(3) = Zdata(Ir)
-                Yp(1) = Xdata(Ij) : Yp(2) = Ydata(Ij) : Yp(3) = Zdata(Ij)
+                Im = KPspring(Ie, 1) : K = KPspring(Ie, 2)
+                Xp(1) = Xdata(Im) : Xp(2) = Ydata(Im) : Xp(3) = Zdata(Im)
+                Yp(1) = Xdata(K) : Yp(2) = Ydata(K) : Yp(3) = Zdata(K)
                 ' Cosv(3)=(Cosv(1),Cosv(2),Cosv(3))　ねじりバネの場合は不要
                 CosCalc2(Xp, Yp, Cosv)
-                For I = 1 To 3
-                    Bm(I) = Cspring(Ie, 1) * Cosv(I) : Pm(I) = Fspring(Ie, 1) * Cosv(I)
+                ' 第１節点は +、第２節点は − の向き。剛性は [B, −B; −B, B]、B = C·cos·cosT
+                For I = 1 To 6
+                    Bm(I) = Cosv((I - 1) Mod 3 + 1) * IIf(I > 3, -1.0!, 1.0!)
                 Next I
-                '
-                ' 以後は要素剛性と同様な方法で処理可能
-                If Ntype < 3 Then
-                    ' From here on, Ir and Ij are equation offsets rather than node numbers, and
-                    ' the comparisons below are made on these offsets.
-                    Ir = Ndim * (Kcomp(Ir) - 1) : Ij = Ndim * (Kcomp(Ij) - 1)
-                Else
-                    Ir = Lr(Ir) - 1 : Ij = Lr(Ij) - 1  '2006'03'1
-                End If
-                '
-                For Iep = 1 To 2
-                    If Iep = 1 Then
-                        ' Both same-node 3×3 blocks get the same sign, while Sg gives the force
-                        ' opposite signs at the two ends.
-                        Im = Ir : Sg = 1.0#
-                    Else
-                        Im = Ij : Sg = -1.0#
+                For I = 1 To 6
+                    Im = Lq(I)
+                    If Im > 0 Then
+                        If iredu = 0 Then TfD(Im) = TfD(Im) + Fspring(Ie, 1) * Bm(I)
+                        ' 対称マトリックスの上三角（Im <= K）のみ格納されている
+                        For M = 1 To 6
+                            K = Lq(M)
+                            If Im <= K Then
+                                Ik = Idiag(K) - K + Im : Tk(Ik) = Tk(Ik) + Cspring(Ie, 1) * Bm(I) * Bm(M)
+                            End If
+                        Next M
                     End If
-                    For I = 1 To 3
-                        Im = Im + 1 : Ik = Idiag(Im) : Tk(Ik) = Tk(Ik) - Bm(I) * Cosv(I)
-                        TfD(Im) = TfD(Im) + Sg * Pm(I)
-                        If I < 3 Then
-                            For M = I + 1 To 3
-                                ' Only the upper triangle of each diagonal block is stored, as
-                                ' entry (Im, K) with K > Im.
-                                K = Im + M - 1 : Ik = Idiag(K) - K + Im : Tk(Ik) = Tk(Ik) - Bm(I) * Cosv(M)
-                            Next
-                        End If
-                        ' 連結地盤(i,j)を持つバネの場合
-                        If Iep = 1 And Ir < Ij Then
-                            ' The coupling block is written once, from the lower-numbered end so
-                            ' that it lands in the upper triangle. Its sign is opposite to that of
-                            ' the diagonal blocks.
-                            For M = 1 To 3
-                                K = Ij + M : Ik = Idiag(K) - K + Im : Tk(Ik) = Tk(Ik) + Bm(I) * Cosv(M)
-                            Next
-                        ElseIf Iep = 2 And Ij < Ir Then
-                            For M = 1 To 3
-                                K = Ir + M : Ik = Idiag(K) - K + Im : Tk(Ik) = Tk(Ik) + Bm(I) * Cosv(M)
-                            Next
-                        End If
-                    Next I
-                Next Iep
+                Next I
             End If
         Next Ie
         '

@@ -96,7 +96,7 @@ Partial Public Class Bars3EPVRCal3
                     End If
                 Next Ke
 
-                If Nspring > 0 Then Call SpringSet()
+                If Nspring > 0 Then Call SpringSet(0)
 
                 For j = 1 To NumEff
                     RKmatb(j) = Tk(j)
@@ -230,7 +230,7 @@ Partial Public Class Bars3EPVRCal3
                 End If
             Next Ke
 
-            If Nspring > 0 Then Call SpringSet()
+            If Nspring > 0 Then Call SpringSet(0)
 
             For j = 1 To NumEff
                 RKmatb(j) = Tk(j)
@@ -401,7 +401,7 @@ Partial Public Class Bars3EPVRCal3
                         End If
                     Next Ke
 
-                    If Nspring > 0 Then Call SpringSet()
+                    If Nspring > 0 Then Call SpringSet(1)
                     For j = 1 To NumEff
                         RKmatb(j) = Tk(j)
                     Next j
