@@ -1,3 +1,6 @@
+' The tests share the module's variables and the message box timer, so they run one at a time
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helpers: a scratch folder for DirOpen and the samples, and a timer that answers the
 ''' program's MsgBox calls (they are modal) and keeps their texts.
