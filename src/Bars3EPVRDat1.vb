@@ -45,6 +45,10 @@ Public Class Bars3EPVRDat1
     'OK：入力された値を共有変数へ
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim i, k As Integer
+        '編集中のセルの値を確定する
+        For Each g As DataGridView In New DataGridView() {DataGridView1, DataGridView2, DataGridView3, DataGridView4}
+            g.EndEdit()
+        Next
         Title = TextBox1.Text
         Fstruct = TextBox2.Text
         KindVEqua = ComboBox1.SelectedIndex
@@ -125,7 +129,9 @@ Public Class Bars3EPVRDat1
     '見出しをコンマで区切って列を加える（並べ替えなし）
     Private Sub AddCols(ByVal g As DataGridView, ByVal h As String)
         For Each s As String In h.Split(",")
-            g.Columns(g.Columns.Add("", s)).SortMode = DataGridViewColumnSortMode.NotSortable
+            Dim c As DataGridViewColumn = g.Columns(g.Columns.Add("", s))
+            c.SortMode = DataGridViewColumnSortMode.NotSortable
+            c.Width = 72
         Next
     End Sub
 
@@ -138,7 +144,6 @@ Public Class Bars3EPVRDat1
 
     '入力された行の数（最後の新しい行は除く）
     Private Function NRow(ByVal g As DataGridView) As Integer
-        g.EndEdit()
         NRow = 0
         For Each r As DataGridViewRow In g.Rows
             If Not r.IsNewRow Then NRow = NRow + 1

@@ -102,7 +102,11 @@ Public Class AnalysisDataTests
         f.Show()
         Assert.Equal(1, f.DataGridView2.Columns.Count)
         f.TextBox5.Text = "0.5"
-        f.DataGridView1(2, 0).Value = "1"
+        ' typed into the cell, as a user does
+        f.DataGridView1.CurrentCell = f.DataGridView1(2, 0)
+        f.DataGridView1.BeginEdit(True)
+        f.DataGridView1.EditingControl.Text = "1"
+        f.DataGridView1.EndEdit()
         f.DataGridView2(1, 3).Value = "7.5"
         f.DataGridView3.Rows.Add("2", "0", "0", "0", "-1", "20")
         f.Button1.PerformClick()
