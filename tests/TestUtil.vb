@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helpers: a scratch folder for DirOpen and the samples, and a timer that answers the
 ''' program's MsgBox calls (they are modal) and keeps their texts.
