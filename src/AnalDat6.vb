@@ -18,22 +18,8 @@ Public Class AnalDat6
         Dim a As String
         Dim fname As String = TextBox1.Text
         If InOut = 0 Then
-            Try
-                Dim sr As New StreamReader(fname)
-                sr.Close()
-            Catch ex As Exception
-                a = "解析データファイルが開けません！"
-                MsgBox(a, , "オープンエラー")
-                Exit Sub
-            End Try
             '読めなければ DfileInputU が前のデータに戻す
-            Try
-                DfileInputU(fname)
-            Catch ex As Exception
-                a = "解析データファイルを読み込めません！"
-                MsgBox(a, , "ファイルエラー")
-                Exit Sub
-            End Try
+            If Not AnalVDat6a.FileRead(fname, AddressOf DfileInputU, "解析データファイル") Then Exit Sub
         Else
             Try
                 If KdataBackup > 0 And File.Exists(fname) Then File.Copy(fname, Path.ChangeExtension(fname, ".bak"), True)
@@ -55,15 +41,10 @@ Public Class AnalDat6
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Dim dlg As FileDialog = OpenFileDialog1
-        If InOut > 0 Then dlg = SaveFileDialog1
-        KfileOK = 0
-        dlg.Filter = "すべてのファイル(*.*)|*.*|データファイル(*.dat)|*.dat"
-        dlg.FilterIndex = 2
-        dlg.FileName = TextBox1.Text
-        dlg.ShowDialog()
-        If KfileOK > 0 Then
-            TextBox1.Text = dlg.FileName
+        If InOut = 0 Then
+            Call AnalVDat6a.FileAsk(OpenFileDialog1, TextBox1)
+        Else
+            Call AnalVDat6a.FileAsk(SaveFileDialog1, TextBox1)
         End If
     End Sub
 
