@@ -1,3 +1,6 @@
+'フォームと共有変数を使うので、テストは並列に走らせない
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Test helpers: a scratch folder for DirOpen and the samples, and a timer that answers the
 ''' program's MsgBox calls (they are modal) and keeps their texts.
