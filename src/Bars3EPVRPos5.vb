@@ -230,11 +230,11 @@ Public Class Bars3EPVRPos5
 
         Res = Res + Cr + Cx
 
-        For I = 1 To 3
+        Do Until Ssr.Peek() = AscW("全")
             Cx = Ssr.ReadLine()
-        Next
+        Loop
 
-        ' These naddMax lines follow three skipped lines: 4 for Ntype 1, 7 otherwise.
+        ' These naddMax lines follow the vibration force lines: 4 for Ntype 1, 7 otherwise.
         For I = 1 To naddMax
             Cx = Ssr.ReadLine()
             Res = Res + Cr + Cx
