@@ -46,7 +46,7 @@ Public Class Bars3EPVRPos3
                 qx(j) = px(n) - dy / d * f * Vend(ie, j) : qy(j) = py(n) + dx / d * f * Vend(ie, j)
                 Dim pn As Pen = If(Vend(ie, j) < 0, Pens.Blue, Pens.Red)
                 g.DrawLine(pn, px(n), py(n), qx(j), qy(j))
-                g.DrawString(Format(Vend(ie, j), "G4"), SystemFonts.DefaultFont, Brushes.Black, qx(j), qy(j))
+                g.DrawString(LTrim(Str(Bars3EPVRPost.SigRound(Vend(ie, j), 4))), SystemFonts.DefaultFont, Brushes.Black, qx(j), qy(j))
                 If KindMises(ie) > 0 Then
                     g.FillEllipse(Brushes.DarkOrange, px(n) + 0.15! * (3 - 2 * j) * dx - 5, py(n) + 0.15! * (3 - 2 * j) * dy - 5, 10, 10)
                 End If

@@ -25,7 +25,7 @@ Public Class Bars3EPVRPost
         Button5.Visible = (KindPost = 4)
         PictureBox1.Visible = (KindPost = 4)
         TextBox4.Visible = (KindPost = 7)
-        If KindPost <> 4 And KindPost <> 7 Then Me.ClientSize = New Size(600, 216)
+        If KindPost <> 4 And KindPost <> 7 Then Me.ClientSize = New Size(Me.ClientSize.Width, PictureBox1.Top)
         ComboBox1.SelectedIndex = 0
         Select Case KindPost
             Case 4
@@ -241,7 +241,7 @@ Public Class Bars3EPVRPost
             If a.Length > 1 AndAlso IsNumeric(a(0)) Then
                 For j = 1 To a.Length - 1
                     If InStr(a(j), ".") > 0 Or InStr(a(j), "E") > 0 Then
-                        a(j) = "  " & Str(Val(Val(a(j)).ToString("G" & nd, Globalization.CultureInfo.InvariantCulture)))
+                        a(j) = "  " & Str(SigRound(Val(a(j)), nd))
                     End If
                 Next
                 s = String.Join(",", a)
@@ -252,6 +252,11 @@ Public Class Bars3EPVRPost
         sw.Close()
         MsgBox(TextBox3.Text & "へ有効桁数" & Str(nd) & "で書き込みました。", , "端数処理")
     End Sub
+
+    '有効桁数 nd に丸めた値（応力図の値の表示も使う）
+    Public Shared Function SigRound(ByVal v As Double, ByVal nd As Integer) As Double
+        Return Val(v.ToString("G" & nd, Globalization.CultureInfo.InvariantCulture))
+    End Function
 
     'アニメーション：次のステップの変位を Pos6 と同じ描き方で（最後の次は最初へ）
     Private Sub AnimeDraw()

@@ -62,6 +62,7 @@ Public Class PostTests
         Assert.True(HasColor(OpenForm(Of Bars3EPVRPos6)().PictureBox1, Bars3VRDraw.OneColor))
         WithMsgBox(Sub() p5.Button3.PerformClick())
         Assert.StartsWith("最大値データ:", Messages.Last())
+        Assert.Contains("全δ", Messages.Last())
     End Sub
 
     <Fact>
