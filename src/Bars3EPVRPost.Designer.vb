@@ -103,7 +103,7 @@ Partial Class Bars3EPVRPost
         'ComboBox1
         '
         Me.ComboBox1.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ComboBox1.Items.AddRange(New Object() {"δX", "δY", "δZ", "θx", "θy", "θz", "振動外力 X", "振動外力 Y", "振動外力 Z", "振動外力 θx", "振動外力 θy", "振動外力 θz"})
+        Me.ComboBox1.Items.AddRange(New Object() {"δX", "δY", "δZ", "θx", "θy", "θz", "Fvx", "Fvy", "Fvz", "Mvx", "Mvy", "Mvz"})
         Me.ComboBox1.Location = New System.Drawing.Point(244, 73)
         Me.ComboBox1.Name = "ComboBox1"
         Me.ComboBox1.Size = New System.Drawing.Size(160, 20)
