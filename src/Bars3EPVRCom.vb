@@ -173,193 +173,182 @@ Public Module Bars3EPVRCom
         Return a
     End Function
 
-    '読み込みに失敗したときに元へ戻すため、全共有変数を退避・復元する
-    Private Function DataKeep() As Object()
+    'ファイルを開いて body で読む。読めなければ全共有変数を読む前の値へ戻し、例外をそのまま返す
+    Private Sub ReadKeep(ByVal fname As String, ByVal body As Action(Of StreamReader))
+        Dim sr As New StreamReader(fname)
         Dim f() As Reflection.FieldInfo = GetType(Bars3EPVRCom).GetFields()
         Dim v(f.Length - 1) As Object
-        For i As Integer = 0 To f.Length - 1
+        Dim i As Integer
+        For i = 0 To f.Length - 1
             v(i) = f(i).GetValue(Nothing)
         Next
-        Return v
-    End Function
-
-    Private Sub DataKeep(ByVal v() As Object)
-        Dim f() As Reflection.FieldInfo = GetType(Bars3EPVRCom).GetFields()
-        For i As Integer = 0 To f.Length - 1
-            f(i).SetValue(Nothing, v(i))
-        Next
+        Try
+            body(sr)
+        Catch ex As Exception
+            For i = 0 To f.Length - 1
+                f(i).SetValue(Nothing, v(i))
+            Next
+            Throw
+        Finally
+            sr.Close()
+        End Try
     End Sub
 
     '構造（Bars3D）ファイルの読み込み
     Public Sub Dfile2InputU(ByVal fname As String)
-        Dim sr As New StreamReader(fname)
-        Dim sv() As Object = DataKeep()
+        Call ReadKeep(fname, AddressOf Dfile2Read)
+    End Sub
+
+    Private Sub Dfile2Read(ByVal sr As StreamReader)
         Dim a() As String
         Dim i, k As Integer
-        Try
-            Title = sr.ReadLine()
-            Ntype = CInt(Rd(sr)(0))
-            If Ntype = 1 Then Ndim = 3 Else Ndim = 6
-            Npoint = CInt(Rd(sr)(0))
-            ReDim Xdata(Npoint), Ydata(Npoint), Zdata(Npoint)
-            For i = 1 To Npoint
-                a = Rd(sr) : Xdata(i) = CSng(a(0)) : Ydata(i) = CSng(a(1)) : Zdata(i) = CSng(a(2))
+        Title = sr.ReadLine()
+        Ntype = CInt(Rd(sr)(0))
+        If Ntype = 1 Then Ndim = 3 Else Ndim = 6
+        Npoint = CInt(Rd(sr)(0))
+        ReDim Xdata(Npoint), Ydata(Npoint), Zdata(Npoint)
+        For i = 1 To Npoint
+            a = Rd(sr) : Xdata(i) = CSng(a(0)) : Ydata(i) = CSng(a(1)) : Zdata(i) = CSng(a(2))
+        Next
+        Nelem = CInt(Rd(sr)(0))
+        ReDim NNelem(Nelem, 2), NumMat(Nelem), KindElem(Nelem), AngleYBar(Nelem), CosYBar(Nelem, 3), KdrawElem(Nelem)
+        For i = 1 To Nelem
+            a = Rd(sr) : NNelem(i, 1) = CInt(a(0)) : NNelem(i, 2) = CInt(a(1))
+            NumMat(i) = CInt(a(2)) : KindElem(i) = CInt(a(3)) : AngleYBar(i) = CSng(a(4))
+        Next
+        Nmat = CInt(Rd(sr)(0))
+        Nbound = CInt(Rd(sr)(0))
+        ReDim Nrest(Nbound), Jdirect(Nbound, 6), Vdirect(Nbound, 6)
+        For i = 1 To Nbound
+            a = Rd(sr) : Nrest(i) = CInt(a(0))
+            For k = 1 To 6
+                Jdirect(i, k) = CInt(a(k)) : Vdirect(i, k) = CSng(a(k + 6))
             Next
-            Nelem = CInt(Rd(sr)(0))
-            ReDim NNelem(Nelem, 2), NumMat(Nelem), KindElem(Nelem), AngleYBar(Nelem), CosYBar(Nelem, 3), KdrawElem(Nelem)
-            For i = 1 To Nelem
-                a = Rd(sr) : NNelem(i, 1) = CInt(a(0)) : NNelem(i, 2) = CInt(a(1))
-                NumMat(i) = CInt(a(2)) : KindElem(i) = CInt(a(3)) : AngleYBar(i) = CSng(a(4))
-            Next
-            Nmat = CInt(Rd(sr)(0))
-            Nbound = CInt(Rd(sr)(0))
-            ReDim Nrest(Nbound), Jdirect(Nbound, 6), Vdirect(Nbound, 6)
-            For i = 1 To Nbound
-                a = Rd(sr) : Nrest(i) = CInt(a(0))
-                For k = 1 To 6
-                    Jdirect(i, k) = CInt(a(k)) : Vdirect(i, k) = CSng(a(k + 6))
-                Next
-            Next
-            Nspring = CInt(Rd(sr)(0))
-            ReDim KPspring(Nspring, 2), Cspring(Nspring, 3), Fspring(Nspring, 3)
-            For i = 1 To Nspring
-                a = Rd(sr) : KPspring(i, 1) = CInt(a(0)) : KPspring(i, 2) = CInt(a(1))
-                For k = 1 To 3
-                    Cspring(i, k) = CSng(a(k + 1)) : Fspring(i, k) = CSng(a(k + 4))
-                Next
-            Next
-            Nforce = CInt(Rd(sr)(0))
-            ReDim KPforce(Nforce), Force(Nforce, 6)
-            For i = 1 To Nforce
-                a = Rd(sr) : KPforce(i) = CInt(a(0))
-                For k = 1 To 6
-                    Force(i, k) = CSng(a(k))
-                Next
-            Next
-            Nsurf = CInt(Rd(sr)(0))
-            ReDim KEsurf(Nsurf), PnormYB(Nsurf), PnormZB(Nsurf), Ptang(Nsurf)
-            For i = 1 To Nsurf
-                a = Rd(sr) : KEsurf(i) = CInt(a(0)) : PnormYB(i) = CSng(a(1)) : PnormZB(i) = CSng(a(2)) : Ptang(i) = CSng(a(3))
-            Next
-            a = Rd(sr) : KindGrav = CInt(a(0))
-            ReDim GravMulti(3)
+        Next
+        Nspring = CInt(Rd(sr)(0))
+        ReDim KPspring(Nspring, 2), Cspring(Nspring, 3), Fspring(Nspring, 3)
+        For i = 1 To Nspring
+            a = Rd(sr) : KPspring(i, 1) = CInt(a(0)) : KPspring(i, 2) = CInt(a(1))
             For k = 1 To 3
-                GravMulti(k) = CSng(a(k))
+                Cspring(i, k) = CSng(a(k + 1)) : Fspring(i, k) = CSng(a(k + 4))
             Next
-            '応力の割増し率（無ければ 1）
-            RateSigma = 1 : RateTau = 1
-            Dim s As String = sr.ReadLine()
-            If s IsNot Nothing AndAlso s.Trim() <> "" Then
-                a = s.Split(",") : RateSigma = CSng(a(0)) : RateTau = CSng(a(1))
-            End If
-            '非拘束の自由度数
-            If Ntype = 3 Then
-                ReDim LrD(Npoint), NvarPD(Npoint)
-                Call NvarPDSet()
-                Norder = LrD(Npoint) - 1 + NvarPD(Npoint)
-            Else
-                Norder = Ndim * Npoint
-            End If
-            For i = 1 To Nbound
-                For k = 1 To If(Ntype = 3, NvarPD(Nrest(i)), Ndim)
-                    If Jdirect(i, k) > 0 Then Norder = Norder - 1
-                Next
+        Next
+        Nforce = CInt(Rd(sr)(0))
+        ReDim KPforce(Nforce), Force(Nforce, 6)
+        For i = 1 To Nforce
+            a = Rd(sr) : KPforce(i) = CInt(a(0))
+            For k = 1 To 6
+                Force(i, k) = CSng(a(k))
             Next
-        Catch ex As Exception
-            DataKeep(sv)
-            Throw
-        Finally
-            sr.Close()
-        End Try
+        Next
+        Nsurf = CInt(Rd(sr)(0))
+        ReDim KEsurf(Nsurf), PnormYB(Nsurf), PnormZB(Nsurf), Ptang(Nsurf)
+        For i = 1 To Nsurf
+            a = Rd(sr) : KEsurf(i) = CInt(a(0)) : PnormYB(i) = CSng(a(1)) : PnormZB(i) = CSng(a(2)) : Ptang(i) = CSng(a(3))
+        Next
+        a = Rd(sr) : KindGrav = CInt(a(0))
+        ReDim GravMulti(3)
+        For k = 1 To 3
+            GravMulti(k) = CSng(a(k))
+        Next
+        '応力の割増し率（無ければ 1）
+        RateSigma = 1 : RateTau = 1
+        Dim s As String = sr.ReadLine()
+        If s IsNot Nothing AndAlso s.Trim() <> "" Then
+            a = s.Split(",") : RateSigma = CSng(a(0)) : RateTau = CSng(a(1))
+        End If
+        '非拘束の自由度数
+        If Ntype = 3 Then
+            ReDim LrD(Npoint), NvarPD(Npoint)
+            Call NvarPDSet()
+            Norder = LrD(Npoint) - 1 + NvarPD(Npoint)
+        Else
+            Norder = Ndim * Npoint
+        End If
+        For i = 1 To Nbound
+            For k = 1 To If(Ntype = 3, NvarPD(Nrest(i)), Ndim)
+                If Jdirect(i, k) > 0 Then Norder = Norder - 1
+            Next
+        Next
     End Sub
 
     '解析データファイル（…VR.dat）の読み込み
     Public Sub DfileInputU(ByVal fname As String)
-        Dim sr As New StreamReader(fname)
-        Dim sv() As Object = DataKeep()
+        Call ReadKeep(fname, AddressOf DfileRead)
+        '構造ファイル名にフォルダが無ければこのファイルと同じフォルダ
+        If Fstruct <> "" AndAlso Not Path.IsPathRooted(Fstruct) Then Fstruct = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(fname)), Fstruct)
+    End Sub
+
+    Private Sub DfileRead(ByVal sr As StreamReader)
         Dim a() As String
         Dim i, k As Integer
-        Try
-            Title = sr.ReadLine()
-            Fstruct = sr.ReadLine().Trim()
-            '構造ファイル名にフォルダが無ければこのファイルと同じフォルダ
-            If Fstruct <> "" AndAlso Not Path.IsPathRooted(Fstruct) Then Fstruct = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(fname)), Fstruct)
-            KindVEqua = CInt(Rd(sr)(0))
-            KindDamp = CInt(Rd(sr)(0))
-            CoeffM = CSng(Rd(sr)(0))
-            CoeffK = CSng(Rd(sr)(0))
-            KindSLoad = CInt(Rd(sr)(0))
-            KindDPL = CInt(Rd(sr)(0))
-            TimeMax = CSng(Rd(sr)(0))
-            DTime = CSng(Rd(sr)(0))
-            NstepF = CInt(Rd(sr)(0))
-            Nstep = CInt(Rd(sr)(0))
-            KindLvib = CInt(Rd(sr)(0))
-            NPvib = CInt(Rd(sr)(0))
-            ReDim KPvib(NPvib), JLoadVib(NPvib, 6)
-            NLvib = 0
-            For i = 1 To NPvib
-                a = Rd(sr) : KPvib(i) = CInt(a(0))
-                For k = 1 To 6
-                    JLoadVib(i, k) = CInt(a(k))
-                    If JLoadVib(i, k) > 0 Then NLvib = NLvib + 1
-                Next
+        Title = sr.ReadLine()
+        Fstruct = sr.ReadLine().Trim()
+        KindVEqua = CInt(Rd(sr)(0))
+        KindDamp = CInt(Rd(sr)(0))
+        CoeffM = CSng(Rd(sr)(0))
+        CoeffK = CSng(Rd(sr)(0))
+        KindSLoad = CInt(Rd(sr)(0))
+        KindDPL = CInt(Rd(sr)(0))
+        TimeMax = CSng(Rd(sr)(0))
+        DTime = CSng(Rd(sr)(0))
+        NstepF = CInt(Rd(sr)(0))
+        Nstep = CInt(Rd(sr)(0))
+        KindLvib = CInt(Rd(sr)(0))
+        NPvib = CInt(Rd(sr)(0))
+        ReDim KPvib(NPvib), JLoadVib(NPvib, 6)
+        NLvib = 0
+        For i = 1 To NPvib
+            a = Rd(sr) : KPvib(i) = CInt(a(0))
+            For k = 1 To 6
+                JLoadVib(i, k) = CInt(a(k))
+                If JLoadVib(i, k) > 0 Then NLvib = NLvib + 1
             Next
-            NvibTime = CInt(Rd(sr)(0))
-            ReDim FLvibTime(NvibTime, NLvib)
-            For i = 1 To NvibTime
-                a = Rd(sr)
-                For k = 1 To NLvib
-                    FLvibTime(i, k) = CSng(a(k - 1))
-                Next
+        Next
+        NvibTime = CInt(Rd(sr)(0))
+        ReDim FLvibTime(NvibTime, NLvib)
+        For i = 1 To NvibTime
+            a = Rd(sr)
+            For k = 1 To NLvib
+                FLvibTime(i, k) = CSng(a(k - 1))
             Next
-            Ndamp = CInt(Rd(sr)(0))
-            ReDim KPdamp(Ndamp, 2), DataDamp(Ndamp, 4)
-            For i = 1 To Ndamp
-                a = Rd(sr) : KPdamp(i, 1) = CInt(a(0)) : KPdamp(i, 2) = CInt(a(1))
-                For k = 1 To 4
-                    DataDamp(i, k) = CSng(a(k + 1))
-                Next
+        Next
+        Ndamp = CInt(Rd(sr)(0))
+        ReDim KPdamp(Ndamp, 2), DataDamp(Ndamp, 4)
+        For i = 1 To Ndamp
+            a = Rd(sr) : KPdamp(i, 1) = CInt(a(0)) : KPdamp(i, 2) = CInt(a(1))
+            For k = 1 To 4
+                DataDamp(i, k) = CSng(a(k + 1))
             Next
-            Norder = CInt(Rd(sr)(0))
-            ReDim RMmatrix(Norder), Cmatrix(Norder)
-            For i = 1 To Norder
-                a = Rd(sr) : RMmatrix(i) = CSng(a(0)) : Cmatrix(i) = CSng(a(1))
-            Next
-        Catch ex As Exception
-            DataKeep(sv)
-            Throw
-        Finally
-            sr.Close()
-        End Try
+        Next
+        Norder = CInt(Rd(sr)(0))
+        ReDim RMmatrix(Norder), Cmatrix(Norder)
+        For i = 1 To Norder
+            a = Rd(sr) : RMmatrix(i) = CSng(a(0)) : Cmatrix(i) = CSng(a(1))
+        Next
     End Sub
 
     '材料データファイルの読み込み
     Public Sub MatFileInputU(ByVal fname As String)
-        Dim sr As New StreamReader(fname)
-        Dim sv() As Object = DataKeep()
+        Call ReadKeep(fname, AddressOf MatFileRead)
+    End Sub
+
+    Private Sub MatFileRead(ByVal sr As StreamReader)
         Dim a() As String
         Dim i, k As Integer
-        Try
-            Nmat = CInt(Rd(sr)(0))
-            ReDim DataMat(Nmat, 14), RouMat(Nmat), NMdiv(Nmat), SigmaMat(Nmat, 0), EpsMat(Nmat, 0)
-            For i = 1 To Nmat
-                a = Rd(sr)
-                For k = 1 To 14
-                    DataMat(i, k) = CSng(a(k - 1))
-                Next
-                a = Rd(sr) : RouMat(i) = CSng(a(0)) : NMdiv(i) = CInt(a(1))
-                If NMdiv(i) > UBound(SigmaMat, 2) Then ReDim Preserve SigmaMat(Nmat, NMdiv(i)), EpsMat(Nmat, NMdiv(i))
-                For k = 1 To NMdiv(i)
-                    a = Rd(sr) : SigmaMat(i, k) = CSng(a(0)) : EpsMat(i, k) = CSng(a(1))
-                Next
+        Nmat = CInt(Rd(sr)(0))
+        ReDim DataMat(Nmat, 14), RouMat(Nmat), NMdiv(Nmat), SigmaMat(Nmat, 0), EpsMat(Nmat, 0)
+        For i = 1 To Nmat
+            a = Rd(sr)
+            For k = 1 To 14
+                DataMat(i, k) = CSng(a(k - 1))
             Next
-        Catch ex As Exception
-            DataKeep(sv)
-            Throw
-        Finally
-            sr.Close()
-        End Try
+            a = Rd(sr) : RouMat(i) = CSng(a(0)) : NMdiv(i) = CInt(a(1))
+            If NMdiv(i) > UBound(SigmaMat, 2) Then ReDim Preserve SigmaMat(Nmat, NMdiv(i)), EpsMat(Nmat, NMdiv(i))
+            For k = 1 To NMdiv(i)
+                a = Rd(sr) : SigmaMat(i, k) = CSng(a(0)) : EpsMat(i, k) = CSng(a(1))
+            Next
+        Next
     End Sub
 
     '部材の局所 y 軸の方向余弦（変形前）
