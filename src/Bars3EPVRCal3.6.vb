@@ -590,16 +590,17 @@ Partial Public Class Bars3EPVRCal3
         gr.Clear(Color.White)
 
         ' --- 文字列表示
+        Dim fnt As New System.Drawing.Font("ＭＳ ゴシック", 9.0!)
         gr.DrawString( _
             pstr, _
-            New System.Drawing.Font("ＭＳ ゴシック", 9.0!), _
+            fnt, _
             Brushes.Black, _
             1.0!, _
             1.0! _
         )
 
         ' ----- 破棄
-        gr.Dispose()
+        gr.Dispose() : fnt.Dispose()
 
 
     End Sub

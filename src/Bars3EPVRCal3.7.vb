@@ -217,7 +217,7 @@ Sjump1:
             kind = 0 : Nb = 0
             Do
                 Nb = Nb + 1
-            Loop Until S.Substring(Kl - Nb, 1) <> "0"
+            Loop Until Nb = Kl OrElse S.Substring(Kl - Nb, 1) <> "0"
         End If
         '
     End Sub
@@ -344,7 +344,7 @@ Sjump1:
             End If
         Next Ie
         '
-        Picturebox3.Dispose()
+        Picturebox3.Dispose() : Fnt.Dispose() : myBrush.Dispose()
         '
     End Sub
     '
@@ -412,7 +412,7 @@ skip:        Next
             TfD(Ie) = TfD(Ie) - X
         Next
         '
-        Picturebox3.Dispose()
+        Picturebox3.Dispose() : Fnt.Dispose() : myBrush.Dispose()
         '
     End Sub
     '
@@ -551,7 +551,7 @@ skip:        Next
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
                             Else
-                                If Smb <= Zbai(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
+                                If Smb <= Ssa(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
                             End If
                         Next
                         Smz = SigmaNew(Ie, Im) - SigmaOld(Ie, Im)
@@ -584,7 +584,7 @@ skip:        Next
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
                             Else
-                                If Smb <= Zbai(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
+                                If Smb <= Ssa(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
                             End If
                         Next
                         Smz = -(SigmaNew(Ie, Im) - SigmaOld(Ie, Im))
@@ -601,7 +601,7 @@ skip:        Next
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
                             Else
-                                If Smb <= Zbai(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
+                                If Smb <= Ssa(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
                             End If
                         Next : Smz = -(SigmaNew(Ie, Im) - SigmaOld(Ie, Im))
                     End If
@@ -610,7 +610,7 @@ skip:        Next
                     Eyb(Ie, Im) = Zba(1) : Ib = 1
                 Else
                     ' This is the compression mirror of the reversal above, with the signs of the
-                    ' stresses and of the origin shift flipped.
+                    ' old stress and of the origin shift flipped; Sbi is measured as above.
                     Smb = -Sba - Bars3EPVRCom.SigmaMat(Kb, -Koff(0) - 1)
                     Kdiv1 = Smb / Zba(-Koff(0))
                     If -Koff(0) > 1 Then
@@ -621,7 +621,7 @@ skip:        Next
                     ' 原点との符号が異なっているので加算になる
                     Aja = EpsBase(Ie, Im) + Kdiv1 + Zbai(1) : Sgb = SigmaOld(Ie, Im) + Ssa(1)
                     If Knew > 0 Then EpsBase(Ie, Im) = Aja : SigmaBase(Ie, Im) = Sgb
-                    Sbi = -SigmaNew(Ie, Im) - Sgb : MatDivSet(Kb, Koff(1), Nmx, Sbi)
+                    Sbi = SigmaNew(Ie, Im) - Sgb : MatDivSet(Kb, Koff(1), Nmx, Sbi)
                     If Koff(1) < 2 Then
                         Eyb(Ie, Im) = Zba(1) : Ib = 1
                     Else
@@ -630,7 +630,7 @@ skip:        Next
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
                             Else
-                                If Smb <= Zbai(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
+                                If Smb <= Ssa(I) Then Epb = Epb + (Smb / Zba(I)) : Exit For Else Epb = Epb + Zbai(I) : Smb = Smb - Ssa(I)
                             End If
                         Next
                         Smz = SigmaNew(Ie, Im) - SigmaOld(Ie, Im)

@@ -69,10 +69,10 @@ Partial Public Class Bars3EPVRCal3
     ''' </summary>
     Private Sub TimConv(ByRef tima As String, rsec As Single)
         Dim hr As Single, min2 As Single
-        ' The remaining seconds are raised by one before rounding. Example: 3725.4 s gives hr = 1
-        ' with 125.4 left, then min2 = 2 and CInt(6.4) = 6.
-        hr = Int(rsec / 3600.0!) : rsec = rsec - hr * 3600.0! : min2 = Int(rsec / 60.0!) : rsec = CInt(rsec + 1 - min2 * 60.0!)
-        ' Str puts a leading space before each non-negative number, giving e.g. " 1h 2min 6s".
+        ' The remaining seconds are cut to whole seconds. Example: 3725.4 s gives hr = 1 with
+        ' 125.4 left, then min2 = 2 and Int(5.4) = 5.
+        hr = Int(rsec / 3600.0!) : rsec = rsec - hr * 3600.0! : min2 = Int(rsec / 60.0!) : rsec = Int(rsec - min2 * 60.0!)
+        ' Str puts a leading space before each non-negative number, giving e.g. " 1h 2min 5s".
         tima = Str(hr) + "h" + Str(min2) + "min" + Str(rsec) + "s"
     End Sub
     ''' <summary>

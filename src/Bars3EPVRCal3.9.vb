@@ -525,7 +525,7 @@ Partial Public Class Bars3EPVRCal3
         Label3.Text = "計算終了   " & sTime
         Me.BringToFront()
         Call MsgBox(s, MsgBoxStyle.OkOnly, "計算確認")
-        g.Dispose()
+        g.Dispose() : myfont.Dispose() : mybrush.Dispose()
         Me.Close()
     End Sub
 End Class

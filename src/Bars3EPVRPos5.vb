@@ -18,8 +18,8 @@ Public Class Bars3EPVRPos5
 
         Ksc = 0
         ' Ksce is the number of progress ticks expected up to and including the chosen step; Kstep
-        ' 20 with Nstep 5 gives 5, so each tick adds 20 percent.
-        Ksce = Kstep / Nstep + 1
+        ' 20 with Nstep 5 gives 5, so each tick adds 20 percent, and a last step 21 gives 6.
+        Ksce = (Kstep + Nstep - 1) \ Nstep + 1
 
         ' Kstep must appear in a step header line, since the loop has no end-of-file exit. TimeNew
         ' is updated at every header, so it ends holding the time of the chosen step.
@@ -101,7 +101,7 @@ Public Class Bars3EPVRPos5
         Ssw.WriteLine(Cx)
         Cx = "要素No.、節点No.、応力"
         Ssw.WriteLine(Cx)
-        Ksce = Kstep / Nstep + 1
+        Ksce = (Kstep + Nstep - 1) \ Nstep + 1
         Do
             Cx = Ssr.ReadLine()
             Cline = Cx.Split(",")

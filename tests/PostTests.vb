@@ -67,10 +67,14 @@ Public Class PostTests
 
     <Fact>
     Public Sub StressWorkFile()
-        Dim rep As String = Calc(NewDir(), "truss")
-        Post(2, rep)
+        ' TimeMax 0.0505 makes the last step 101, one past the last tenth
+        Dim d As String = NewDir(), l() As String = File.ReadAllLines(Path.Combine(d, "trussVR.dat"))
+        l(8) = "0.0505" : File.WriteAllLines(Path.Combine(d, "trussVR.dat"), l)
+        Post(2, Calc(d, "truss"))
         Dim p5 As Bars3EPVRPos5 = OpenForm(Of Bars3EPVRPos5)()
+        p5.TextBox1.Text = "101"
         p5.Button1.PerformClick()
+        Assert.Equal(0.0505!, TimeNew)
         Assert.Equal(2 + 2 * Nelem, File.ReadAllLines(Fy2).Length)
         Assert.StartsWith("σf max", OpenForm(Of Bars3EPVRPos3)().Label1.Text)
         WithMsgBox(Sub() p5.Button3.PerformClick())
