@@ -47,9 +47,9 @@ Public Class AnalVDat6a
     End Sub
 
     '（FileOk で KfileOK = 1、選ばれたときだけ名前を t へ）
-    Friend Shared Sub FileAsk(ByVal dlg As FileDialog, ByVal t As TextBox)
+    Friend Shared Sub FileAsk(ByVal dlg As FileDialog, ByVal t As TextBox, Optional ByVal kind As String = "データファイル(*.dat)|*.dat")
         KfileOK = 0
-        dlg.Filter = "すべてのファイル(*.*)|*.*|データファイル(*.dat)|*.dat"
+        dlg.Filter = "すべてのファイル(*.*)|*.*|" & kind
         dlg.FilterIndex = 2
         dlg.FileName = t.Text
         dlg.ShowDialog()

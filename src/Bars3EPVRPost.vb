@@ -288,31 +288,13 @@ Public Class Bars3EPVRPost
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        KfileOK = 0
-        OpenFileDialog1.Filter = "すべてのファイル(*.*)|*.*|計算結果ファイル(*.rep)|*.rep"
-        OpenFileDialog1.FilterIndex = 2
-        OpenFileDialog1.FileName = TextBox1.Text
-        OpenFileDialog1.ShowDialog()
-        If KfileOK > 0 Then
-            TextBox1.Text = OpenFileDialog1.FileName
-            Call OutName()
-        End If
+        Call AnalVDat6a.FileAsk(OpenFileDialog1, TextBox1, "計算結果ファイル(*.rep)|*.rep")
+        If KfileOK > 0 Then Call OutName()
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
-        KfileOK = 0
-        If KindPost = 6 Then
-            SaveFileDialog1.Filter = "すべてのファイル(*.*)|*.*|計算結果ファイル(*.rep)|*.rep"
-        Else
-            SaveFileDialog1.Filter = "すべてのファイル(*.*)|*.*|CSVファイル(*.csv)|*.csv"
-        End If
-        SaveFileDialog1.FilterIndex = 2
-        SaveFileDialog1.FileName = TextBox3.Text
-        SaveFileDialog1.OverwritePrompt = True
-        SaveFileDialog1.ShowDialog()
-        If KfileOK > 0 Then
-            TextBox3.Text = SaveFileDialog1.FileName
-        End If
+        ' SaveFileDialog asks before it overwrites (OverwritePrompt is True by default)
+        Call AnalVDat6a.FileAsk(SaveFileDialog1, TextBox3, If(KindPost = 6, "計算結果ファイル(*.rep)|*.rep", "CSVファイル(*.csv)|*.csv"))
     End Sub
 
     Private Sub OpenFileDialog1_FileOk(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
