@@ -1,5 +1,5 @@
 ''' <summary>
-''' Analysis data menu (issue 4) and the save as analysis file (job 5 of issue 3): AnalDat6 reads and
+''' Analysis data menu and the save as analysis file: AnalDat6 reads and
 ''' saves, Bars3EPVRDat1 edits, the options and the unsaved-edit guard of the menu.
 ''' </summary>
 Public Class AnalysisDataTests
