@@ -142,14 +142,14 @@ Partial Public Class Bars3EPVRCal3
         ' The modulus is the average of the two end values held in Eyb for this bar.
         Dim cy As Single = 0.5 * (Eyb(ie, 1) + Eyb(ie, 2))
         Dim pois, Vmatr, Wmatr, Alen As Single
-        Dim Rorpl2G As Single
+        Dim Jt As Single
         Dim c1 As Single
 
         pois = DataMat(num, 2)
-        Dim Gmodul As Single = DataMat(num, 4)
+        Dim Area As Single = DataMat(num, 4)
         Vmatr = DataMat(num, 5)
         Wmatr = DataMat(num, 6)
-        Rorpl2G = DataMat(num, 7)
+        Jt = DataMat(num, 7)
 
         ' c1 = cy / (2(1 + pois)). For pois = 0.25 this is cy / 2.5.
         c1 = cy / (2 * (1 + pois))
@@ -158,8 +158,8 @@ Partial Public Class Bars3EPVRCal3
 
         Dim ALenQ As Single = Alen * Alen
         Dim ALenC As Single = Alen * ALenQ
-        Dim ck As Single = cy * Gmodul / Alen
-        Dim cm As Single = c1 * Rorpl2G / Alen
+        Dim ck As Single = cy * Area / Alen
+        Dim cm As Single = c1 * Jt / Alen
         Dim cv1, cv2, cv3, cv4 As Single
         ' Kind 2 uses the fixed-fixed coefficients 12, 6 and 4. Kinds 3 and 4 use the
         ' single-release coefficients 3, 3 and 3. Kind 1 uses only the axial term ck.
@@ -346,7 +346,7 @@ Partial Public Class Bars3EPVRCal3
 
         ' Em1 is the total bar mass term Rou · DataMat(num, 4) · length. All mass coefficients
         ' below are fractions of it.
-        Em1 = Rou * Gmodul * Alen
+        Em1 = Rou * Area * Alen
         Em2 = Em1 / 3
         ' Em5 is reused: here it is Em2/2 for the axial pair, and Kind 2 later reassigns it to
         ' 9·Em1/70. This is safe only because the axial entries are written first.
@@ -374,9 +374,9 @@ Partial Public Class Bars3EPVRCal3
                 Em5 = 9 * Em1 / 70
                 Em6 = 13 * Em1 * Alen / 420
                 ' cy no longer holds the averaged modulus from here on. It becomes (Vmatr + Wmatr)
-                ' / Gmodul for the torsional mass, so all stiffness work must come before this
+                ' / Area for the torsional mass, so all stiffness work must come before this
                 ' point.
-                cy = (Vmatr + Wmatr) / Gmodul
+                cy = (Vmatr + Wmatr) / Area
                 Em7 = Em1 * cy / 3
                 Em8 = 0.5 * Em7
                 Em9 = Em1 * ALenQ / 105
@@ -468,7 +468,7 @@ Partial Public Class Bars3EPVRCal3
             Em4 = 11 * Em1 * Alen / 210
             Em5 = 9 * Em1 / 70
             Em6 = 13 * Em1 * Alen / 420
-            cy = (Vmatr + Wmatr) / Gmodul
+            cy = (Vmatr + Wmatr) / Area
             Em7 = Em1 * cy / 3
             Em8 = 0.5 * Em7
             Em9 = Em1 * ALenQ / 105
@@ -546,20 +546,20 @@ Partial Public Class Bars3EPVRCal3
         Kind = KindElem(ie)
         num = NumMat(ie)
         Dim cy As Single = 0.5 * (Eyb(ie, 1) + Eyb(ie, 2))
-        Dim pois, Vmatr, Wmatr, Rorpl2G, Alen As Single
+        Dim pois, Vmatr, Wmatr, Jt, Alen As Single
         Dim c1 As Single
         Dim cv1, cv2, cv3, cv4, Sum As Single
         pois = DataMat(num, 2)
-        Dim Gmodul = DataMat(num, 4)
+        Dim Area = DataMat(num, 4)
         Vmatr = DataMat(num, 5)
         Wmatr = DataMat(num, 6)
-        Rorpl2G = DataMat(num, 7)
+        Jt = DataMat(num, 7)
         c1 = cy / (2 * (1 + pois))
         Alen = RlenBar(ie)
         Dim aq As Single = Alen * Alen
         Dim ac As Single = Alen * aq
-        Dim ck As Single = cy * Gmodul / Alen
-        Dim cm As Single = c1 * Rorpl2G / Alen
+        Dim ck As Single = cy * Area / Alen
+        Dim cm As Single = c1 * Jt / Alen
         ' The coefficients are the same as in CoeffMatrixSK: 12, 6 and 4 for Kind 2, and 3, 3 and
         ' 3 otherwise. Kind 1 gets only ck.
         If Kind = 2 Then
@@ -746,19 +746,19 @@ Partial Public Class Bars3EPVRCal3
 
         num = NumMat(ie)
         Dim cy As Single = 0.5 * (Eyb(ie, 1) + Eyb(ie, 2))
-        Dim pois, Vmatr, Wmatr, Rorpl2G, Alen As Single
+        Dim pois, Vmatr, Wmatr, Jt, Alen As Single
         Dim c1 As Single
         Dim cv1, cv2, cv3, cv4, Sum As Single
         pois = DataMat(num, 2)
-        Dim Gmodul = DataMat(num, 4)
+        Dim Area = DataMat(num, 4)
         Vmatr = DataMat(num, 5)
         Wmatr = DataMat(num, 6)
-        Rorpl2G = DataMat(num, 7)
+        Jt = DataMat(num, 7)
         c1 = cy / (2 * (1 + pois))
         Alen = RlenBar(ie)
         Dim aq As Single = Alen * Alen
         Dim ac As Single = Alen * aq
-        Dim ck As Single = cy * Gmodul / Alen
+        Dim ck As Single = cy * Area / Alen
         Select Case Ntype
             Case 1
 
@@ -781,7 +781,7 @@ Partial Public Class Bars3EPVRCal3
                 cv4 = 6 * cy * Vmatr / aq
                 ' EK11 is the torsional term. EK31 and Ek12 are the 4EI/L bending terms about the
                 ' two local axes.
-                EK11 = c1 * Rorpl2G / Alen
+                EK11 = c1 * Jt / Alen
                 Ek12 = 4 * cy * Wmatr / Alen
                 EK31 = 4 * cy * Vmatr / Alen
                 Ek(1, 1) = ck

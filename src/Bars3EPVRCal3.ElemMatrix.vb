@@ -553,7 +553,7 @@ Partial Public Class Bars3EPVRCal3
         Dim val As Single, valy As Single, valz As Single, yssb1 As Single
         Dim valmax As Single, valmin As Single, sigmam As Single
         Dim sigmay As Single, sigmaz As Single
-        Dim esiga As Double, dval As Double
+        Dim Area As Double, dval As Double
         Dim vy1 As Double, vy2 As Double, vz1 As Double, vz2 As Double
         Dim fval(4) As Single
         Dim smax(2) As Single, smin(2) As Single, tauy(2) As Single, tauz(2) As Single
@@ -584,7 +584,7 @@ Partial Public Class Bars3EPVRCal3
                 EForce(i) = dval
             Next i
             jj = NumMat(ie)
-            esiga = DataMat(jj, 4)
+            Area = DataMat(jj, 4)
             '要素力の算出
             For i = 1 To k0 '全自由度に対して
                 dval = 0.0
@@ -594,7 +594,7 @@ Partial Public Class Bars3EPVRCal3
                 EForce(i) = dval
             Next i
             jj = NumMat(ie)
-            esiga = DataMat(jj, 4)
+            Area = DataMat(jj, 4)
             '応力の算定/////////////////////////////////////////////////////////////////////////////
             For j0 = 1 To 2
                 j1 = Ndim * (j0 - 1)
@@ -609,7 +609,7 @@ Partial Public Class Bars3EPVRCal3
                 EForce(j1 + 1) = af(1) + BarForce(ie, j0)
                 EForce(j1 + 2) = af(2) + BarYShear(ie, j0)
                 EForce(j1 + 3) = af(3) + BarZShear(ie, j0)
-                sigmaz = EForce(j1 + 1) / esiga
+                sigmaz = EForce(j1 + 1) / Area
                 ja = 0
                 Select Case Ntype
                     Case 2
@@ -660,8 +660,8 @@ Partial Public Class Bars3EPVRCal3
                     sigmay = Math.Abs(EForce(j1 + 4)) / DataMat(jj, 14)
                 End If
                 '２軸せん断応力の算出  2009/03/20
-                vy1 = Math.Abs(EForce(j1 + 2)) * DataMat(jj, 12) / esiga
-                vz1 = Math.Abs(EForce(j1 + 3)) * DataMat(jj, 13) / esiga
+                vy1 = Math.Abs(EForce(j1 + 2)) * DataMat(jj, 12) / Area
+                vz1 = Math.Abs(EForce(j1 + 3)) * DataMat(jj, 13) / Area
                 tauy(j0) = RateTau * (vy1 + sigmay)
                 tauz(j0) = RateTau * (vz1 + sigmay)
                 '////////////////降伏確認(2009/02/13)////////////////////////////////////////

@@ -429,7 +429,7 @@ Partial Public Class Bars3EPVRCal3
 
         Dim s1, s2 As String
         Dim ne, ie, ii, inc, ic0, jj, kk, ll, nmat, ib, ibb, ibb2, ibb3 As Integer
-        Dim Young, y1, y2, yc, sy, s, temp, sum As Double
+        Dim Area, y1, y2, yc, sy, s, temp, sum As Double
         Dim smb, sxU, sxL, sx, ty, tz As Single
         Dim smize As Single
         Dim smbx(4), sm(6), smax(2), smin(2), tauy(2), tauz(2) As Single
@@ -533,7 +533,7 @@ Partial Public Class Bars3EPVRCal3
             Next jj
 
             nmat = NumMat(ne)            '  for {DataMat}
-            Young = DataMat(nmat, 4)     '  for {DataMat}
+            Area = DataMat(nmat, 4)     '  for {DataMat}
 
             '** {EForce} to {EForceNew}
 
@@ -559,7 +559,7 @@ Partial Public Class Bars3EPVRCal3
                 Next kk
 
                 ' sm(0) is the σf column and the base of every combined stress below.
-                sm(0) = CSng(EForce(ll + 1) / Young)
+                sm(0) = CSng(EForce(ll + 1) / Area)
 
                 '** Check whether 'Beam type'
 
@@ -653,8 +653,8 @@ Partial Public Class Bars3EPVRCal3
 
                 '> 新しい相当応力計算法
                 '> τyz，τzx
-                y1 = Math.Abs(EForce(ll + 2)) * DataMat(nmat, 12) / Young
-                y2 = Math.Abs(EForce(ll + 3)) * DataMat(nmat, 13) / Young
+                y1 = Math.Abs(EForce(ll + 2)) * DataMat(nmat, 12) / Area
+                y2 = Math.Abs(EForce(ll + 3)) * DataMat(nmat, 13) / Area
                 ' Each shear stress includes the torsional part smize and is scaled by RateTau.
                 tauy(ii) = CSng(RateTau * (y1 + smize))
                 tauz(ii) = CSng(RateTau * (y2 + smize))
@@ -688,11 +688,11 @@ Partial Public Class Bars3EPVRCal3
                 If Ntype = 1 Then
                     ' For Ntype = 1 this is the τA column, and the equivalent stress becomes |σf|,
                     ' replacing the value above.
-                    sm(1) = CSng(yc * s / Young)
+                    sm(1) = CSng(yc * s / Area)
                     smb = Math.Abs(sm(0))
                 Else
                     ' Overwrites sm(5) after the min/max loop has already used it.
-                    sm(5) = CSng(yc * s / Young)       '◆ σA max
+                    sm(5) = CSng(yc * s / Area)       '◆ σA max
                 End If
 
                 '> ステップ毎の<応力成分>出力

@@ -384,7 +384,7 @@ Partial Public Class Bars3EPVRCal3
         ReDim EForceNew(Nelem, 12)
         ReDim EForceOld(Nelem, 12)
         '
-        Dim imat, i, j, m, n As Integer
+        Dim ip, i, j, m, n As Integer
         Dim ems As Single
         '
         For i = 1 To Nelem
@@ -401,26 +401,26 @@ Partial Public Class Bars3EPVRCal3
         Next i
         '
         If (Ntype < 3) Then
-            For imat = 1 To Npoint
-                j = Ndim * (imat - 1)
+            For ip = 1 To Npoint
+                j = Ndim * (ip - 1)
                 For i = 1 To Ndim
                     j += 1
                     ' Maps each global component to its node. With Ndim=6, components 7 to 12
                     ' belong to node 2.
-                    Nodemb(j) = imat
+                    Nodemb(j) = ip
                 Next i
-            Next imat
+            Next ip
         Else 'Ntype >= 3
             ReDim LrD(Npoint)
             ReDim NvarPD(Npoint)
             NvarPDSet()
             'Nall Re-definition
             Nall = LrD(Npoint) - 1 + NvarPD(Npoint)
-            For imat = 1 To Npoint
-                For j = LrD(imat) To LrD(imat) + NvarPD(imat) - 1
-                    Nodemb(j) = imat
+            For ip = 1 To Npoint
+                For j = LrD(ip) To LrD(ip) + NvarPD(ip) - 1
+                    Nodemb(j) = ip
                 Next j
-            Next imat
+            Next ip
             '
             ReDim Lr(Npoint)
             ' Lr gives each node the start of its block in compressed order, using NvarP of that
@@ -476,9 +476,9 @@ Partial Public Class Bars3EPVRCal3
         Dim mbb, isb As Integer
         Dim Match As Integer
         Dim m, kR, kA, kB, kt As Integer
-        Dim nspring0 As Integer
+        Dim neff As Integer
         Dim isp(Npoint) As Integer
-        nspring0 = 0
+        neff = 0
         mbb = Ndim * (Ndim - 1) / 2
         For i = 1 To Npoint
             ' Only nodes within mb positions before node i are searched for connections. A
@@ -569,7 +569,7 @@ Partial Public Class Bars3EPVRCal3
                 ' This removes the upper triangle of the diagonal block. With Ndim=6 and nlast=2
                 ' it adds 2*36-15=57, which matches the second pass: the sum over kt of (6+kt) is
                 ' 36+21=57.
-                nspring0 += nlast * Ndim * Ndim - mbb
+                neff += nlast * Ndim * Ndim - mbb
             Else
                 nlast = 0
                 For n = 1 To NvarP(i)
@@ -582,14 +582,14 @@ Partial Public Class Bars3EPVRCal3
                         End If
                     Next m
                 Next n
-                nspring0 += nlast
+                neff += nlast
             End If
         Next i
 
         ' NumEff0 and Idiag0 keep the initial layout so it can be restored after NumEff or Idiag
         ' change.
-        NumEff = nspring0
-        NumEff0 = nspring0
+        NumEff = neff
+        NumEff0 = neff
 
         ReDim Tk(NumEff)
         ReDim RKmatb(NumEff)
@@ -597,7 +597,7 @@ Partial Public Class Bars3EPVRCal3
         ReDim Idiag(Nall)
         ReDim Idiag0(Nall)
         ' This must repeat the first pass step for step. Otherwise Idiag would point past NumEff.
-        nspring0 = 0
+        neff = 0
         mbb = 0
         For i = 1 To Npoint
             isb = i - mb + 1
@@ -682,13 +682,13 @@ Partial Public Class Bars3EPVRCal3
                             kB = Ndim
                         End If
                         For kA = 1 To kB
-                            nspring0 += 1
+                            neff += 1
                         Next kA
                     Next m
                     ' Idiag(mbb) is the cumulative number of stored entries up to and including
                     ' the diagonal of equation mbb. The column height is therefore
                     ' Idiag(mbb)-Idiag(mbb-1).
-                    Idiag(mbb) = nspring0
+                    Idiag(mbb) = neff
                 Next kt
             Else
                 For nd = 1 To NvarP(i)  'Ntype >= 3
@@ -696,12 +696,12 @@ Partial Public Class Bars3EPVRCal3
                     mbb += 1
                     For j = ilast To i
                         If (j < i) Then
-                            nspring0 += NvarP(j)
+                            neff += NvarP(j)
                         Else
-                            nspring0 += nd
+                            neff += nd
                         End If
                     Next j
-                    Idiag(mbb) = nspring0
+                    Idiag(mbb) = neff
                 Next nd
             End If
         Next i
@@ -748,7 +748,7 @@ Partial Public Class Bars3EPVRCal3
     ''' </summary>
     Private Sub LoadVibSet(ByRef kh As Integer, ByVal kind As Integer, ByVal istep As Integer, ByVal nstepb As Integer)
         ' nstepb = Tbn / DT
-        Dim i, k, nd, kbase, nc, Match As Integer
+        Dim i, k, nd, kbase, nc, ieq As Integer
         Dim cb As Single = 0.0
         Dim rt As Single = 0.0
         Dim Fload As Single
@@ -774,8 +774,8 @@ Partial Public Class Bars3EPVRCal3
                 End If
                 For nc = 1 To nd
                     If (JLoadVib(i, nc) > 0) Then
-                        Match = Lcomp(kbase + nc)
-                        If (Match > 0) Then
+                        ieq = Lcomp(kbase + nc)
+                        If (ieq > 0) Then
                             If (kh = 0) Then 'checked
                                 Fload = cb * FLoadVibI(i, nc) + rt * FLoadVib(i, nc)
                             Else
@@ -786,9 +786,9 @@ Partial Public Class Bars3EPVRCal3
                             If (kind = 0) Then
                                 ' Assigned, not added, so this replaces any value already at that
                                 ' equation. kind=1 writes a prescribed acceleration instead.
-                                TfD(Match) = Fload
+                                TfD(ieq) = Fload
                             Else
-                                Accel2(Match) = Fload
+                                Accel2(ieq) = Fload
                             End If
                         End If
                     End If

@@ -443,7 +443,7 @@ Partial Public Class Bars3EPVRCal3
         Dim ihc As Integer
         Dim bmin As Single     'AxisCheckの作業変数
         Dim srt2(3) As Integer     'Improveされた結果の配列をKcomp作成に至る前に保持するための場所
-        Dim lsnew(3) As Integer     'Improveでの一時的作業場所
+        Dim lsNew(3) As Integer     'Improveでの一時的作業場所
         '
         Dim iw(Npoint) As Integer     '並べ替えた節点番号の作業配列
         Dim ls(Npoint) As Integer     '節点自由度の作業配列
@@ -476,7 +476,6 @@ Partial Public Class Bars3EPVRCal3
 
         ihc = 0
         For ip = 1 To 3
-            ' lsNew and lsnew name the same array, since Visual Basic ignores case.
             lsNew(1) = ip
 
             'ix1,ix2を代入する

@@ -294,15 +294,15 @@ Sjump1:
         Dim Kd As Integer, K As Integer, M As Integer
         '
         Dim X As Double, Icp As Integer, Icounter As Integer
-        Dim Picturebox3 As System.Drawing.Graphics = PictureBox2.CreateGraphics()
+        Dim gr As System.Drawing.Graphics = PictureBox2.CreateGraphics()
         Dim Fnt As New Font("ＭＳ ゴシック", 9) : Dim myBrush As Brush = New SolidBrush(Color.Black)
         S2 = ""
         '
         S1 = "ｿﾙﾊﾞｰ1 計算中   " : TimCal(1, S2) : S1 = S1 & S2
         '
         '描画領域をクリア
-        Picturebox3.Clear(System.Drawing.Color.White)
-        Picturebox3.DrawString(S1, Fnt, myBrush, 1, 1)
+        gr.Clear(System.Drawing.Color.White)
+        gr.DrawString(S1, Fnt, myBrush, 1, 1)
         System.Windows.Forms.Application.DoEvents()
 
         Icounter = 0
@@ -344,7 +344,7 @@ Sjump1:
             End If
         Next Ie
         '
-        Picturebox3.Dispose() : Fnt.Dispose() : myBrush.Dispose()
+        gr.Dispose() : Fnt.Dispose() : myBrush.Dispose()
         '
     End Sub
     '
@@ -359,7 +359,7 @@ Sjump1:
         Dim K As Integer, M As Integer
         '
         Dim X As Double
-        Dim Picturebox3 As System.Drawing.Graphics = PictureBox2.CreateGraphics()
+        Dim gr As System.Drawing.Graphics = PictureBox2.CreateGraphics()
         Dim Fnt As New Font("ＭＳ ゴシック", 9) : Dim myBrush As Brush = New SolidBrush(Color.Black)
 
         S2 = ""
@@ -367,8 +367,8 @@ Sjump1:
         S1 = "ｿﾙﾊﾞｰ2 計算中   " : TimCal(1, S2) : S1 = S1 & S2
         '
         '描画領域をクリア
-        Picturebox3.Clear(System.Drawing.Color.White)
-        Picturebox3.DrawString(S1, Fnt, myBrush, 1, 1)
+        gr.Clear(System.Drawing.Color.White)
+        gr.DrawString(S1, Fnt, myBrush, 1, 1)
         System.Windows.Forms.Application.DoEvents()
 
         For Ie = 2 To Nx
@@ -412,7 +412,7 @@ skip:        Next
             TfD(Ie) = TfD(Ie) - X
         Next
         '
-        Picturebox3.Dispose() : Fnt.Dispose() : myBrush.Dispose()
+        gr.Dispose() : Fnt.Dispose() : myBrush.Dispose()
         '
     End Sub
     '
@@ -518,7 +518,7 @@ skip:        Next
         Dim I As Integer, Ib As Integer, Im As Integer, Kb As Integer
         Dim Koff(1) As Integer
         Dim Nmx As Integer
-        Dim Aja As Single, Epb As Single, Sgb As Single, Smb As Single, Smz As Single, Kdiv1 As Single
+        Dim Aja As Single, Epb As Single, Sgb As Single, Smb As Single, Smz As Single, EpsOld As Single
         Dim Ssa(Bars3EPVRCom.NMdiv(Bars3EPVRCom.NumMat(Ie))) As Single
         Dim Zba(Bars3EPVRCom.NMdiv(Bars3EPVRCom.NumMat(Ie))) As Single
         Dim Zbai(Bars3EPVRCom.NMdiv(Bars3EPVRCom.NumMat(Ie))) As Single
@@ -560,16 +560,16 @@ skip:        Next
                 ElseIf Koff(0) = 1 And Koff(1) = -1 Then ' 応力の方向は逆でも降伏区域としては同じ
                     Eyb(Ie, Im) = Zba(1) : Ib = 1
                 Else
-                    ' Load reversal: Kdiv1 is the strain from the curve origin up to the old
+                    ' Load reversal: EpsOld is the strain from the curve origin up to the old
                     ' stress. The new origin (Aja, Sgb) is set one first-segment step (Zbai(1),
                     ' Ssa(1)) back from the old state.
-                    Smb = Sba - Bars3EPVRCom.SigmaMat(Kb, Koff(0) - 1) : Kdiv1 = Smb / Zba(Koff(0))
+                    Smb = Sba - Bars3EPVRCom.SigmaMat(Kb, Koff(0) - 1) : EpsOld = Smb / Zba(Koff(0))
                     If Koff(0) > 1 Then
                         For I = 1 To Koff(0) - 1
-                            Kdiv1 = Kdiv1 + Zbai(I)
+                            EpsOld = EpsOld + Zbai(I)
                         Next
                     End If
-                    Aja = EpsBase(Ie, Im) + Kdiv1 - Zbai(1) : Sgb = SigmaOld(Ie, Im) - Ssa(1)
+                    Aja = EpsBase(Ie, Im) + EpsOld - Zbai(1) : Sgb = SigmaOld(Ie, Im) - Ssa(1)
                     ' The moved origin is stored only when Knew > 0. With Knew <= 0 the call is a
                     ' trial that updates Eyb alone, so the same step can be evaluated again.
                     If Knew > 0 Then EpsBase(Ie, Im) = Aja : SigmaBase(Ie, Im) = Sgb
@@ -612,14 +612,14 @@ skip:        Next
                     ' This is the compression mirror of the reversal above, with the signs of the
                     ' old stress and of the origin shift flipped; Sbi is measured as above.
                     Smb = -Sba - Bars3EPVRCom.SigmaMat(Kb, -Koff(0) - 1)
-                    Kdiv1 = Smb / Zba(-Koff(0))
+                    EpsOld = Smb / Zba(-Koff(0))
                     If -Koff(0) > 1 Then
                         For I = 1 To -Koff(0) - 1
-                            Kdiv1 = Kdiv1 + Zbai(I)
+                            EpsOld = EpsOld + Zbai(I)
                         Next
                     End If
                     ' 原点との符号が異なっているので加算になる
-                    Aja = EpsBase(Ie, Im) + Kdiv1 + Zbai(1) : Sgb = SigmaOld(Ie, Im) + Ssa(1)
+                    Aja = EpsBase(Ie, Im) + EpsOld + Zbai(1) : Sgb = SigmaOld(Ie, Im) + Ssa(1)
                     If Knew > 0 Then EpsBase(Ie, Im) = Aja : SigmaBase(Ie, Im) = Sgb
                     Sbi = SigmaNew(Ie, Im) - Sgb : MatDivSet(Kb, Koff(1), Nmx, Sbi)
                     If Koff(1) < 2 Then

@@ -374,7 +374,7 @@ Jump200:
 
         Dim ntsecold, ie, j, ii, idn, nodee, ntsec As Integer
         Dim jj(2) As Integer
-        Dim weigh, heig As Single, f(2) As Single, w(2) As Single
+        Dim weigh, Area As Single, f(2) As Single, w(2) As Single
         Dim fx, fy, fz, Wy, Wz, wei, weig As Single
 
         ntsecold = 0
@@ -385,7 +385,7 @@ Jump200:
             If ntsec <> ntsecold Then
                 ntsecold = ntsec
                 weigh = DataMat(ntsec, 3)
-                heig = DataMat(ntsec, 4)
+                Area = DataMat(ntsec, 4)
             End If
             If weigh <= 0.0# Then Continue For
             For j = 1 To 2
@@ -393,7 +393,7 @@ Jump200:
                 ' Offsets +1..+3 are the end node's translations and +4..+6 its rotations.
                 jj(j) = Ndim * (Kcomp(nodee) - 1)
             Next j
-            wei = weigh * heig * RlenBar(ie)
+            wei = weigh * Area * RlenBar(ie)
             For ii = 1 To 3
                 If GravMulti(ii) = 0.0# Then GoTo Jump200
                 weig = wei * GravMulti(ii)
@@ -500,7 +500,7 @@ Jump200:
 
         Dim ntsecold, ie, j, ii, idn, nodee, ntsec, kdb As Integer
         Dim jj(2) As Integer
-        Dim weigh, heig As Double, f(2) As Double, w(2) As Double
+        Dim weigh, Area As Double, f(2) As Double, w(2) As Double
         Dim fx, fy, fz, Wx, Wy, Wz, wei, weig As Double
 
         ntsecold = 0
@@ -509,14 +509,14 @@ Jump200:
             If ntsec <> ntsecold Then
                 ntsecold = ntsec
                 weigh = DataMat(ntsec, 3)
-                heig = DataMat(ntsec, 4)
+                Area = DataMat(ntsec, 4)
             End If
             If weigh <= 0.0# Then Continue For
             For j = 1 To 2
                 nodee = NNelem(ie, j)
                 jj(j) = Lr(nodee) - 1
             Next j
-            wei = weigh * heig * RlenBar(ie)
+            wei = weigh * Area * RlenBar(ie)
             For ii = 1 To 3
                 If GravMulti(ii) = 0.0# Then GoTo Jump200
                 weig = wei * GravMulti(ii)

@@ -387,18 +387,18 @@ Partial Public Class Bars3EPVRCal3
     Private Sub CoeffMatrix(ByVal istage As Integer, ByVal ie As Integer)
         Dim k As Integer = NumMat(ie)
         ' The stiffness uses the mean of the two end values in Eyb.
-        Dim Gm As Single = 0.5 * (Eyb(ie, 1) + Eyb(ie, 2))
+        Dim Ey As Single = 0.5 * (Eyb(ie, 1) + Eyb(ie, 2))
         Dim Nu As Single = DataMat(k, 2)
         Dim T As Single = DataMat(k, 3)
         Dim Area As Single = DataMat(k, 4)
         Dim H1 As Single = DataMat(k, 5)
         Dim H2 As Single = DataMat(k, 6)
         Dim Jt As Single = DataMat(k, 7)
-        ' Isotropic relation. For example, Nu=0.3 gives G = Gm/2.6.
-        Dim G As Single = Gm / (2 * (1 + Nu))
+        ' Isotropic relation. For example, Nu=0.3 gives G = Ey/2.6.
+        Dim G As Single = Ey / (2 * (1 + Nu))
         Dim Ro As Single = RouMat(k)
         Dim L As Single = RlenBar(ie), L2 As Single = L * L, L3 As Single = L * L2
-        Dim EoL As Single = Gm * Area / L
+        Dim EoL As Single = Ey * Area / L
         Dim T1, T2, T3, T4, T5, T6, T7 As Single
         ' Type 1 has only axial stiffness between the two ends' first components. Type 2 is a
         ' 12-term beam with H2 for the 2-6-8-12 set and H1 for the 3-5-9-11 set.
@@ -406,10 +406,10 @@ Partial Public Class Bars3EPVRCal3
             Case 1
                 Ek(1, 1) = EoL : Ek(1, 4) = -EoL : Ek(4, 1) = -EoL : Ek(4, 4) = EoL
             Case 2
-                T1 = 12 * Gm * H2 / L3 : T2 = 6 * Gm * H2 / L2
-                T3 = 12 * Gm * H1 / L3 : T4 = 6 * Gm * H1 / L2
-                T5 = G * Jt / L : T6 = 4 * Gm * H1 / L
-                T7 = 4 * Gm * H2 / L
+                T1 = 12 * Ey * H2 / L3 : T2 = 6 * Ey * H2 / L2
+                T3 = 12 * Ey * H1 / L3 : T4 = 6 * Ey * H1 / L2
+                T5 = G * Jt / L : T6 = 4 * Ey * H1 / L
+                T7 = 4 * Ey * H2 / L
                 Ek(1, 1) = EoL : Ek(1, 7) = -EoL : Ek(7, 1) = -EoL
                 Ek(2, 2) = T1 : Ek(2, 6) = T2 : Ek(6, 2) = T2 : Ek(2, 8) = -T1
                 Ek(8, 2) = -T1 : Ek(2, 12) = T2 : Ek(12, 2) = T2

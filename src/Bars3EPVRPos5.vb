@@ -74,7 +74,7 @@ Public Class Bars3EPVRPos5
         Dim Ksteps As Integer
         Dim fmx As Single
 
-        Dim Rdisp(14) As Single
+        Dim Rstress(14) As Single
 
         ProgressBar1.Visible = True
 
@@ -143,40 +143,40 @@ Public Class Bars3EPVRPos5
                 I = Cline(1)     '----要素No.
                 J = Cline(2)     '----節点No.
                 For N1 = 1 To N0
-                    Rdisp(N1) = CSng(Cline(N1 + 2))
+                    Rstress(N1) = CSng(Cline(N1 + 2))
                 Next
                 '------ 応力データの作成
                 Select Case Kvalue
                     Case 1, 2
-                        fmx = Rdisp(1)
+                        fmx = Rstress(1)
                     ' Kvalue 3 to 6 and 8 read values 8 to 13, which exist only when N0 is 14;
                     ' Button1_Click and the form load never leave those Kvalues set when Ntype is
                     ' 1.
                     Case 3
-                        fmx = Rdisp(8)
+                        fmx = Rstress(8)
                     Case 4
-                        fmx = Rdisp(9)
+                        fmx = Rstress(9)
                     Case 5
-                        fmx = Rdisp(10)
+                        fmx = Rstress(10)
                     Case 6
-                        fmx = Rdisp(11)
+                        fmx = Rstress(11)
                     Case 7
                         ' Ntype 1 rows are shorter, so τ and Mises come from values 5 and 6
                         ' instead of 12 and 14; both are taken as absolute values, as Label3 tells
                         ' the user.
                         If Ntype = 1 Then
-                            fmx = Math.Abs(Rdisp(5))
+                            fmx = Math.Abs(Rstress(5))
                         Else
-                            fmx = Math.Abs(Rdisp(12))
+                            fmx = Math.Abs(Rstress(12))
                         End If
 
                     Case 8
-                        fmx = Rdisp(13)
+                        fmx = Rstress(13)
                     Case 9
                         If Ntype = 1 Then
-                            fmx = Math.Abs(Rdisp(6))
+                            fmx = Math.Abs(Rstress(6))
                         Else
-                            fmx = Math.Abs(Rdisp(14))
+                            fmx = Math.Abs(Rstress(14))
                         End If
                 End Select
                 Cx = Str(I) + ",  " + Str(J) + ",  " + Str(fmx)
@@ -397,9 +397,9 @@ Public Class Bars3EPVRPos5
         ProgressBar1.Visible = False
         TextBox1.Text = LTrim(Str(Kstep))
 
-        Dim tmax As Single
-        tmax = TimeMax * Kstep / Kmax
-        Label6.Text = "左記指定時の時間は" + Str(tmax)
+        Dim tstep As Single
+        tstep = TimeMax * Kstep / Kmax
+        Label6.Text = "左記指定時の時間は" + Str(tstep)
     End Sub
     '
     '
@@ -475,7 +475,7 @@ Public Class Bars3EPVRPos5
         Dim ch As String
         Dim kerr As Integer
         Dim cx As String = ""
-        Dim Tmax As Single
+        Dim tstep As Single
         If e.KeyChar = vbCr Then
             kerr = 0
             Kstep = Val(TextBox1.Text)
@@ -485,8 +485,8 @@ Public Class Bars3EPVRPos5
                 cx = "指定の時間メッシュ番号がオーバーです！"
                 kerr = 1
             Else
-                Tmax = TimeMax * Kstep / Kmax
-                Label6.Text = "左記指定時の時間は" + Str(Tmax)
+                tstep = TimeMax * Kstep / Kmax
+                Label6.Text = "左記指定時の時間は" + Str(tstep)
             End If
 
             If kerr > 0 Then
