@@ -513,7 +513,6 @@ Partial Public Class Bars3EPVRCal3
                     ni = ni + 1
                     ja = ja + 1
                     jd = ja
-                    NPrefer(ni) = jd
                     If iy > jb Then
                         NPrefer(ni) = 0
                     Else

@@ -434,7 +434,6 @@ Partial Public Class Bars3EPVRCal3
         Dim smize As Single
         Dim smbx(4), sm(6), smax(2), smin(2), tauy(2), tauz(2) As Single
         Dim sxB1, syB1, sxB2, syB2 As Double
-        Dim sTime As Double
         Dim bf(6) As Double
 
         s1 = ""
@@ -460,8 +459,6 @@ Partial Public Class Bars3EPVRCal3
             SwK.WriteLine("＊＊ 応力・軸力等の出力 ＊＊")
             SwK.WriteLine(s1)
         End If
-
-        sTime = TimeNew
 
         For ie = 1 To Npoint
 
@@ -700,8 +697,8 @@ Partial Public Class Bars3EPVRCal3
                 If kind > 0 Then
                     ' Arguments are element, node, end index (ForceOut only) and EForce offset;
                     ' FMaxMin changes ic0 through ByRef.
-                    ForceOut(ne, ie, ii, ll, CSng(sTime), smb, sm)
-                    FMaxMin(ic0, ne, ie, ll, CSng(sTime), smb, sm)
+                    ForceOut(ne, ie, ii, ll, TimeNew, smb, sm)
+                    FMaxMin(ic0, ne, ie, ll, TimeNew, smb, sm)
                 End If
 
                 '** Von Mises stress for stress extrapolation

@@ -13,7 +13,7 @@ Partial Public Class Bars3EPVRCal3
         '分布荷重設定（弾性）
         'HLoadの設定
         'End Sub: TfD
-        Dim i, j, k, m, n As Integer
+        Dim i, j, k, m As Integer
         Dim fA, fB, fC, f2, fL As Single
         Dim ic(2) As Integer
         For i = 1 To Nsurf '# of Surface Load
@@ -137,7 +137,7 @@ Partial Public Class Bars3EPVRCal3
         '分布荷重設定　（弾塑性）
         'Derived from HLoadSet
         'End Sub: TfD
-        Dim i, j, k, m, n As Integer
+        Dim i, j, k, m As Integer
         ' Same as HLoadSet, but node blocks start at Lr and have variable length. The end
         ' reactions and moments depend on KindElem.
         Dim fA, fB, fC, f2, fL As Double
@@ -314,15 +314,12 @@ Partial Public Class Bars3EPVRCal3
         'End Sub: #Accel2 To Disp2
         Dim i As Integer
         Dim dbeta As Single
-        Dim dc0, dc1 As Single
         Dim BetaG As Single
         BetaG = 0.65
         dbeta = 1.0F - BetaG
         For i = 1 To nx
             If (KAccSet(i) = 0) Then
-                dc0 = BetaG * Accel0(i)
-                dc1 = dbeta * Accel2(i)
-                Accel2(i) = dc0 + dc1
+                Accel2(i) = BetaG * Accel0(i) + dbeta * Accel2(i)
                 Disp2(i) = BetaG * Disp0(i) + dbeta * Disp2(i)
                 Vel2(i) = BetaG * Vel0(i) + dbeta * Vel2(i)
             End If
@@ -718,7 +715,7 @@ Partial Public Class Bars3EPVRCal3
         'End Sub:FLoadVib(Loop body) To itime
         Dim j, nco, k, ntnum As Integer
         kh = 0  'current Loading
-        If (itime <= NvibTime) Then 'checked
+        If (itime <= NvibTime) Then
             ntnum = 0
             For j = 1 To NPvib
                 If (Ntype < 3) Then
@@ -727,7 +724,6 @@ Partial Public Class Bars3EPVRCal3
                     k = KPvib(j)
                     nco = NvarPD(k)
                 End If
-                'checked
                 For nco = 1 To nco
                     If (JLoadVib(j, nco) > 0) Then
                         ntnum += 1
@@ -776,12 +772,11 @@ Partial Public Class Bars3EPVRCal3
                     If (JLoadVib(i, nc) > 0) Then
                         ieq = Lcomp(kbase + nc)
                         If (ieq > 0) Then
-                            If (kh = 0) Then 'checked
+                            If (kh = 0) Then
                                 Fload = cb * FLoadVibI(i, nc) + rt * FLoadVib(i, nc)
                             Else
                                 Fload = FLoadVib(i, nc)
                             End If
-                            'checked
                             FLoadVibX(i, nc) = Fload
                             If (kind = 0) Then
                                 ' Assigned, not added, so this replaces any value already at that

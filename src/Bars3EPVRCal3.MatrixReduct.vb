@@ -625,13 +625,13 @@ Partial Public Class Bars3EPVRCal3
         SwK.WriteLine(str2)
         SwK.WriteLine(Title)
 
-        str2 = CStr("［入力ﾃﾞｰﾀﾌｧｲﾙ］") + "," + Fm
+        str2 = "［入力ﾃﾞｰﾀﾌｧｲﾙ］" + "," + Fm
         SwK.WriteLine(str2)
 
-        str2 = CStr("［Bars3Dデータファイル］") + "," + Fstruct
+        str2 = "［Bars3Dデータファイル］" + "," + Fstruct
         SwK.WriteLine(str2)
 
-        str2 = CStr("［材料データファイル］") + "," + Fmat
+        str2 = "［材料データファイル］" + "," + Fmat
         SwK.WriteLine(str2)
 
         If KindSLoad = 0 Then
@@ -650,16 +650,16 @@ Partial Public Class Bars3EPVRCal3
         SwK.WriteLine(str2)
 
         ' Str puts a leading space before non-negative numbers.
-        str2 = CStr("計算打切り時間") + "," + Str(TimeMax)
+        str2 = "計算打切り時間" + "," + Str(TimeMax)
         SwK.WriteLine(str2)
 
-        str2 = CStr("計算時間間隔") + "," + Str(DTime)
+        str2 = "計算時間間隔" + "," + Str(DTime)
         SwK.WriteLine(str2)
 
-        str2 = CStr("振動外力時間間隔の倍率") + "," + Str(NstepF)
+        str2 = "振動外力時間間隔の倍率" + "," + Str(NstepF)
         SwK.WriteLine(str2)
 
-        str2 = CStr("出力時間間隔の倍率") + "," + Str(Nstep)
+        str2 = "出力時間間隔の倍率" + "," + Str(Nstep)
         SwK.WriteLine(str2)
 
         str1 = "-------------------------------------------------------"
@@ -667,15 +667,15 @@ Partial Public Class Bars3EPVRCal3
 
         SwK.WriteLine("＊＊＊ 計算結果 ＊＊＊")
 
-        str2 = CStr("Ｍ行列要素の最大値") + "," + Str(RMmax)
+        str2 = "Ｍ行列要素の最大値" + "," + Str(RMmax)
         SwK.WriteLine(str2)
 
         If KindVEqua = 1 Then
-            str2 = CStr("Ｃ行列要素の最大値") + "," + Str(Cmax)
+            str2 = "Ｃ行列要素の最大値" + "," + Str(Cmax)
             SwK.WriteLine(str2)
         End If
 
-        str2 = CStr("Ｋ行列要素の最大値") + "," + Str(RKmax)
+        str2 = "Ｋ行列要素の最大値" + "," + Str(RKmax)
         SwK.WriteLine(str2)
 
     End Sub

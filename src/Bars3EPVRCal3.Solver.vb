@@ -229,9 +229,8 @@ Sjump1:
         Dim kbufs(Npoint) As Integer
         Dim worksort(Npoint) As Single
         '
-        Dim Kn As Integer = kbuf(1)
         ' kbuf(1) chooses the coordinate to sort the nodes by: 1 for X, 2 for Y, 3 for Z.
-        Select Case Kn
+        Select Case kbuf(1)
             Case 1
                 For I = 1 To Npoint
                     kbufs(I) = I
@@ -285,7 +284,7 @@ Sjump1:
         '
         Dim S1 As String, S2 As String
         '
-        Dim I As Integer, Ie As Integer, Ij As Integer, Ik As Integer, Im As Integer, Imp As Integer
+        Dim Ie As Integer, Ij As Integer, Ik As Integer, Im As Integer, Imp As Integer
         ' In-place LDLᵀ factorisation of the skyline matrix Tk. Afterwards each diagonal holds D
         ' and each off-diagonal holds L, so Solver2 can reuse the factors for any load vector.
         ' Column 1 needs no work, which is why the loop starts at 2.
@@ -352,7 +351,7 @@ Sjump1:
         '
         Dim S1 As String, S2 As String
         '
-        Dim I As Integer, Ie As Integer, Ij As Integer, Ik As Integer, Im As Integer, Imp As Integer
+        Dim Ie As Integer, Ij As Integer, Ik As Integer, Im As Integer, Imp As Integer
         ' Solves with the factors from Solver1, all in place in TfD: forward substitution with
         ' unit L, then division by D, then back substitution with Lᵀ. Mh only bounds the
         ' back-substitution scan.
@@ -490,27 +489,27 @@ skip:        Next
         ' segment containing Smb; a flat segment gives its start strain. When As0 is not above
         ' Eps1, Ej falls back to DataMat(Kb, 1). Example: a first break strain of 2.0 gives Eps1 =
         ' 0.002. Smb = 0 leaves As0 at 0, and Kdiv is set only for non-zero Smb.
-        Dim Eps1 As Single = Bars3EPVRCom.EpsMat(Kb, 1) * 0.001 : As0 = 0.0#
+        Dim Eps1 As Single = EpsMat(Kb, 1) * 0.001 : As0 = 0.0#
         If Smb = 0.0# Then
-            Ej = Bars3EPVRCom.SigmaMat(Kb, 1) / Bars3EPVRCom.EpsMat(Kb, 1)
+            Ej = SigmaMat(Kb, 1) / EpsMat(Kb, 1)
         Else
-            For I = 1 To Bars3EPVRCom.NMdiv(Kb)
+            For I = 1 To NMdiv(Kb)
                 ' The last segment is taken even when Smb lies above its top stress, so As0 is
                 ' extrapolated along it.
-                If Smb <= Bars3EPVRCom.SigmaMat(Kb, I) Or I = Bars3EPVRCom.NMdiv(Kb) Then
+                If Smb <= SigmaMat(Kb, I) Or I = NMdiv(Kb) Then
                     Kdiv = I
-                    Sb = Bars3EPVRCom.SigmaMat(Kb, I) - Bars3EPVRCom.SigmaMat(Kb, I - 1)
+                    Sb = SigmaMat(Kb, I) - SigmaMat(Kb, I - 1)
                     If Sb = 0.0# Then
-                        As0 = Bars3EPVRCom.EpsMat(Kb, I - 1)
+                        As0 = EpsMat(Kb, I - 1)
                     Else
-                        Ea = Bars3EPVRCom.EpsMat(Kb, I) - Bars3EPVRCom.EpsMat(Kb, I - 1) : Ec = (Smb - Bars3EPVRCom.SigmaMat(Kb, I - 1)) * Ea / Sb : As0 = Bars3EPVRCom.EpsMat(Kb, I - 1) + Ec
+                        Ea = EpsMat(Kb, I) - EpsMat(Kb, I - 1) : Ec = (Smb - SigmaMat(Kb, I - 1)) * Ea / Sb : As0 = EpsMat(Kb, I - 1) + Ec
                     End If
                     Exit For
                 End If
             Next
         End If
         If As0 > Eps1 Then Ej = Smb / As0 : Exit Sub
-        Ej = Bars3EPVRCom.DataMat(Kb, 1)
+        Ej = DataMat(Kb, 1)
     End Sub
     '
     Private Sub StateCalc2(ByVal Ie As Integer, ByVal Knew As Integer)
@@ -519,15 +518,15 @@ skip:        Next
         Dim Koff(1) As Integer
         Dim Nmx As Integer
         Dim Aja As Single, Epb As Single, Sgb As Single, Smb As Single, Smz As Single, EpsOld As Single
-        Dim Ssa(Bars3EPVRCom.NMdiv(Bars3EPVRCom.NumMat(Ie))) As Single
-        Dim Zba(Bars3EPVRCom.NMdiv(Bars3EPVRCom.NumMat(Ie))) As Single
-        Dim Zbai(Bars3EPVRCom.NMdiv(Bars3EPVRCom.NumMat(Ie))) As Single
+        Dim Ssa(NMdiv(NumMat(Ie))) As Single
+        Dim Zba(NMdiv(NumMat(Ie))) As Single
+        Dim Zbai(NMdiv(NumMat(Ie))) As Single
         Dim Sba As Single, Sbi As Single
         '
-        Kb = Bars3EPVRCom.NumMat(Ie) : Nmx = Bars3EPVRCom.NMdiv(Kb)
+        Kb = NumMat(Ie) : Nmx = NMdiv(Kb)
         For I = 1 To Nmx
-            Ssa(I) = Bars3EPVRCom.SigmaMat(Kb, I) - Bars3EPVRCom.SigmaMat(Kb, I - 1)
-            Zbai(I) = Bars3EPVRCom.EpsMat(Kb, I) - Bars3EPVRCom.EpsMat(Kb, I - 1)
+            Ssa(I) = SigmaMat(Kb, I) - SigmaMat(Kb, I - 1)
+            Zbai(I) = EpsMat(Kb, I) - EpsMat(Kb, I - 1)
             Zba(I) = Ssa(I) / Zbai(I)
         Next
         ' 1 2ループは各方向
@@ -546,7 +545,7 @@ skip:        Next
                         ' Epb starts with the strain left to the end of the old segment, and Smb
                         ' is the stress still to be carried past that break. Later segments are
                         ' then walked, with the last segment taking any remainder.
-                        Epb = (Bars3EPVRCom.SigmaMat(Kb, Koff(0)) - Sba) / Zba(Koff(0)) : Smb = Sbi - Bars3EPVRCom.SigmaMat(Kb, Koff(0))
+                        Epb = (SigmaMat(Kb, Koff(0)) - Sba) / Zba(Koff(0)) : Smb = Sbi - SigmaMat(Kb, Koff(0))
                         For I = Koff(0) + 1 To Koff(1)
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
@@ -563,7 +562,7 @@ skip:        Next
                     ' Load reversal: EpsOld is the strain from the curve origin up to the old
                     ' stress. The new origin (Aja, Sgb) is set one first-segment step (Zbai(1),
                     ' Ssa(1)) back from the old state.
-                    Smb = Sba - Bars3EPVRCom.SigmaMat(Kb, Koff(0) - 1) : EpsOld = Smb / Zba(Koff(0))
+                    Smb = Sba - SigmaMat(Kb, Koff(0) - 1) : EpsOld = Smb / Zba(Koff(0))
                     If Koff(0) > 1 Then
                         For I = 1 To Koff(0) - 1
                             EpsOld = EpsOld + Zbai(I)
@@ -579,7 +578,7 @@ skip:        Next
                     Else
                         ' After reversal, the path is credited with two first-segment strain steps
                         ' before the later segments are walked.
-                        Epb = 2.0 * Zbai(1) : Smb = -Sbi - Bars3EPVRCom.SigmaMat(Kb, 1)
+                        Epb = 2.0 * Zbai(1) : Smb = -Sbi - SigmaMat(Kb, 1)
                         For I = 2 To -Koff(1)
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
@@ -596,7 +595,7 @@ skip:        Next
                     If Koff(1) = Koff(0) Then
                         Eyb(Ie, Im) = Zba(-Koff(0)) : Ib = 1
                     Else
-                        Epb = (Bars3EPVRCom.SigmaMat(Kb, -Koff(0)) + Sba) / Zba(-Koff(0)) : Smb = -Sbi - Bars3EPVRCom.SigmaMat(Kb, -Koff(0))
+                        Epb = (SigmaMat(Kb, -Koff(0)) + Sba) / Zba(-Koff(0)) : Smb = -Sbi - SigmaMat(Kb, -Koff(0))
                         For I = -Koff(0) + 1 To -Koff(1)
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))
@@ -611,7 +610,7 @@ skip:        Next
                 Else
                     ' This is the compression mirror of the reversal above, with the signs of the
                     ' old stress and of the origin shift flipped; Sbi is measured as above.
-                    Smb = -Sba - Bars3EPVRCom.SigmaMat(Kb, -Koff(0) - 1)
+                    Smb = -Sba - SigmaMat(Kb, -Koff(0) - 1)
                     EpsOld = Smb / Zba(-Koff(0))
                     If -Koff(0) > 1 Then
                         For I = 1 To -Koff(0) - 1
@@ -625,7 +624,7 @@ skip:        Next
                     If Koff(1) < 2 Then
                         Eyb(Ie, Im) = Zba(1) : Ib = 1
                     Else
-                        Epb = 2.0 * Zbai(1) : Smb = Sbi - Bars3EPVRCom.SigmaMat(Kb, 1)
+                        Epb = 2.0 * Zbai(1) : Smb = Sbi - SigmaMat(Kb, 1)
                         For I = 2 To Koff(1)
                             If I = Nmx Then
                                 Epb = Epb + (Smb / Zba(Nmx))

@@ -83,8 +83,8 @@ Partial Public Class Bars3EPVRCal3
         Dim secA As Single, secB As Single, rsec As Single
         rsec = 0.0#
         If date1.Date <> date2.Date Then rsec = 86400.0#
-        secA = 3600 * date1.Hour + 60 * date1.Minute + date1.Second : secA = CSng(secA + 0.001 * date1.Millisecond)
-        secB = rsec + 3600 * date2.Hour + 60 * date2.Minute + date2.Second : secB = CSng(secB + 0.001 * date2.Millisecond)
+        secA = 3600 * date1.Hour + 60 * date1.Minute + date1.Second : secA = secA + 0.001 * date1.Millisecond
+        secB = rsec + 3600 * date2.Hour + 60 * date2.Minute + date2.Second : secB = secB + 0.001 * date2.Millisecond
         rsec = secB - secA
         TimeLap = rsec
     End Function
@@ -498,7 +498,7 @@ Jump200:
         'used for node joint input and lateral load response spectrum analysis
         'also for resolution of the actually applied gravity load
 
-        Dim ntsecold, ie, j, ii, idn, nodee, ntsec, kdb As Integer
+        Dim ntsecold, ie, j, ii, idn, nodee, ntsec As Integer
         Dim jj(2) As Integer
         Dim weigh, Area As Double, f(2) As Double, w(2) As Double
         Dim fx, fy, fz, Wx, Wy, Wz, wei, weig As Double
@@ -524,8 +524,7 @@ Jump200:
                 fz = weig * CosZBar(ie, ii)
                 fx = weig * CosXBar(ie, ii)
                 If fy = 0.0# Then GoTo Jump30
-                kdb = KindElem(ie)
-                Select Case kdb
+                Select Case KindElem(ie)
                     ' KindElem 3 puts 3/8 of the load at end 1 and 5/8 at end 2, with moment
                     ' fy*L/8 only at end 2. Kind 4 is the mirror image. Example: fy = 8, L = 2 and
                     ' kind 3 give w = 3 and 5, with Wy = 2.

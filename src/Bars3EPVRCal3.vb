@@ -149,7 +149,7 @@ Partial Public Class Bars3EPVRCal3
     ''' </summary>
     Private Sub AccelCalc(ByVal mh As Integer)
         Dim i, N1, j, j1, N2, N3 As Integer
-        Dim a, Ao, dt, Bo As Double
+        Dim a, Ao, dt As Double
 
         '・・・・・・速度ベクトルの貢献・・・・・・
 
@@ -222,8 +222,7 @@ Partial Public Class Bars3EPVRCal3
         If KindLvib = 1 And KVibOff = 0 Then
             For i = 1 To NLvib
                 j = KCLvib(i)
-                Bo = Accel2(j)
-                RestCond(j, Mband, Norder, Bo)
+                RestCond(j, Mband, Norder, Accel2(j))
             Next
         End If
         Solver1(Norder)
@@ -389,7 +388,6 @@ Partial Public Class Bars3EPVRCal3
         ' The stiffness uses the mean of the two end values in Eyb.
         Dim Ey As Single = 0.5 * (Eyb(ie, 1) + Eyb(ie, 2))
         Dim Nu As Single = DataMat(k, 2)
-        Dim T As Single = DataMat(k, 3)
         Dim Area As Single = DataMat(k, 4)
         Dim H1 As Single = DataMat(k, 5)
         Dim H2 As Single = DataMat(k, 6)

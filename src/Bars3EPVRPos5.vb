@@ -68,7 +68,6 @@ Public Class Bars3EPVRPos5
     End Sub
     '============================================================
     Private Sub CfileInput2U(ByVal fxx As String, ByVal fyy As String)
-        Dim Lpoint(Npoint) As Integer
         Dim Cx, Cline() As String
         Dim I, J, K, L, N0, N1 As Integer
         Dim Ksteps As Integer
@@ -93,8 +92,6 @@ Public Class Bars3EPVRPos5
         Dim Ssw As System.IO.StreamWriter
         Ssw = New System.IO.StreamWriter(fyy)
         Dim Ksc, Ksce As Integer
-
-        Ksc = 0
 
         Ksc = 0
         Cx = "対象の応力ファイル"
@@ -206,7 +203,7 @@ Public Class Bars3EPVRPos5
     Private Sub ResMaxData1U()
 
         Dim Cx As String
-        Dim naddMax, I, J As Integer
+        Dim naddMax, I As Integer
 
         If Ntype = 1 Then
             naddMax = 4
@@ -247,7 +244,7 @@ Public Class Bars3EPVRPos5
 
     Private Sub ResMaxData2U()
         Dim Cx As String
-        Dim I, J As Integer
+        Dim I As Integer
         Dim Kfile As Integer
 
         Dim Ssr As System.IO.StreamReader
@@ -472,7 +469,6 @@ Public Class Bars3EPVRPos5
 
 
     Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox1.KeyPress
-        Dim ch As String
         Dim kerr As Integer
         Dim cx As String = ""
         Dim tstep As Single
