@@ -505,12 +505,8 @@ Partial Public Class Bars3EPVRCal3
         '*** 応力の計算ルーチン
         '***********************
 
-        If Ntype = 1 Then
-            ' Number of end components copied into bf: 3 for Ntype = 1, 6 otherwise.
-            ibb = 3
-        Else
-            ibb = 6
-        End If
+        ' Number of end components copied into bf
+        ibb = Ndim
 
         For ne = 1 To Nelem
 
@@ -837,7 +833,7 @@ Partial Public Class Bars3EPVRCal3
         For ii = 1 To Nbound
             If Ntype < 3 Then
                 ll = Ndim * (Kcomp(Nrest(ii)) - 1)
-                If Ntype = 1 Then nn = 3 Else nn = 6
+                nn = Ndim
             Else
                 jj = Nrest(ii)
                 ll = Lr(jj) - 1
@@ -870,7 +866,7 @@ Partial Public Class Bars3EPVRCal3
             For ie = 1 To Npoint
                 If Ntype < 3 Then
                     jj = Ndim * (Kcomp(ie) - 1)
-                    If Ntype = 1 Then nn = 3 Else nn = 6
+                    nn = Ndim
                 Else
                     jj = Lr(ie) - 1
                     nn = NvarP(Kcomp(ie))
@@ -886,7 +882,7 @@ Partial Public Class Bars3EPVRCal3
                 ie = Nrest(ii)
                 If Ntype < 3 Then
                     jj = Ndim * (Kcomp(ie) - 1)
-                    If Ntype = 1 Then nn = 3 Else nn = 6
+                    nn = Ndim
                 Else
                     jj = Lr(ie) - 1
                     nn = NvarP(Kcomp(ie))

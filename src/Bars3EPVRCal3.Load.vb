@@ -109,7 +109,7 @@ Partial Public Class Bars3EPVRCal3
                         ' 6 degrees of freedom per node. Otherwise Lr and NvarP give a variable
                         ' count per point.
                         Nadr = Ndim * (Kcomp(Nrest(Jrest)) - 1)
-                        If Ntype = 1 Then n = 3 Else n = 6
+                        n = Ndim
                     Else
                         Le = Nrest(Jrest) : Nadr = Lr(Le) - 1 : n = NvarP(Kcomp(Le))
                     End If
