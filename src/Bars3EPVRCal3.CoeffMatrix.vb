@@ -292,8 +292,8 @@ Partial Public Class Bars3EPVRCal3
             Ek(9, 3) = Ek(3, 9)
             Ek(3, 11) = emult * Ek(3, 11) - Crate * cv4
             Ek(11, 3) = Ek(3, 11)
-            ' Torsion and the (5,11) and (6,12) couplings have no released counterpart, so they
-            ' scale with Crate alone. With Crate = 0 they drop to zero.
+            ' Torsion and the (5,11) coupling have no released counterpart, so they scale with
+            ' Crate alone. With Crate = 0 they drop to zero.
             Ek(4, 4) = Crate * cm
             Ek(4, 10) = -Crate * cm
             Ek(10, 4) = Ek(4, 10)

@@ -563,7 +563,7 @@ Partial Public Class Bars3EPVRCal3
         istage = 1
         'Efb()の作成、及びＫのデータの作成
         If Ntype = 1 Then
-            ' Six end values for two nodes in 2-D, twelve in 3-D; j3 is the number read per node.
+            ' Six end values for a truss (three per node), twelve otherwise; j3 is the number per node.
             k0 = 6 '２次元で座標軸を作っている場合
             j3 = 3  ' 2020/11/19
         Else

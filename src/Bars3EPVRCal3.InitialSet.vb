@@ -20,7 +20,7 @@ Partial Public Class Bars3EPVRCal3
             j = KEsurf(i) 'Element number
             For k = 1 To 2 'k-th End of Member
                 m = NNelem(j, k)
-                ' Each node owns slots ic+1 to ic+6, with translations first and then rotations.
+                ' Each node owns slots ic+1 to ic+Ndim, with translations first and then rotations.
                 ' For Ntype=2 a node block therefore needs at least six entries.
                 ic(k) = Ndim * (Kcomp(m) - 1)
             Next k
@@ -478,7 +478,7 @@ Partial Public Class Bars3EPVRCal3
         neff = 0
         mbb = Ndim * (Ndim - 1) / 2
         For i = 1 To Npoint
-            ' Only nodes within mb positions before node i are searched for connections. A
+            ' Only nodes within mb - 1 positions before node i are searched for connections. A
             ' connection further back is not counted, so mb must cover the widest node spread of
             ' any element, spring or damper.
             isb = i - mb + 1

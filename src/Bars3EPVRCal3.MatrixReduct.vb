@@ -337,7 +337,7 @@ Partial Public Class Bars3EPVRCal3
         For i = 1 To Nall
             If Nodemb(i) > 0 Then
                 ' idl counts only unrestrained DOFs, so RMmatrix is read in that order, while
-                ' Lcomp gives the position of the diagonal.
+                ' Lcomp gives the reduced equation and Idiag its diagonal.
                 idl = idl + 1
                 ildof = Lcomp(i)
                 RMmatb(Idiag(ildof)) = RMmatrix(idl)

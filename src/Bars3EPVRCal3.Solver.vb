@@ -87,7 +87,7 @@ Sjump1:
                             SwK.WriteLine(S)
                             If I = 0 Or I > 3 Then CalcRes = CalcRes & Cr & S
                         Case Else
-                            ' Shear and Mises entries (I >= 4) get only a max line.
+                            ' The τA and Mises entries (I >= 4) get only a max line.
                             If I < 4 Then
                                 S = MsgS & "min," & VB.Space(J)
                                 Sb = Str(Zfmin(I)) : Kn = (16 - Len(Sb)) : S = S & Sb & "," & VB.Space(Kn)

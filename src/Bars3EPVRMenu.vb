@@ -33,8 +33,7 @@ Public Class Bars3EPVRMenu
         ' The recent-file slot is copied into Fstruct before AnalVDat6a is shown, so the form is
         ' created after the chosen name is in place.
         Fstruct = UFileA(i)
-        ' InOut is 0 here because the form is opened to read a file; the save menus set it to 1
-        ' for the same forms.
+        ' InOut is 0 here because the form is opened to read a file; the save menus set it to 1.
         InOut = 0
         Dim fFileOpen As New AnalVDat6a
         fFileOpen.Show()
